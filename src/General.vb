@@ -1,0 +1,106 @@
+Imports System.Runtime.InteropServices
+Imports PELRETRA.reportetiendas
+Imports CapaNegocio
+
+Partial Module General
+
+    Private Const SW_SHOWMINNOACTIVE As Integer = 7
+    Private Const SW_SHOWNORMAL As Integer = 1
+    Private Const SW_HIDE As Integer = 0
+
+    Private Declare Function GetConsoleWindow Lib "kernel32.dll" () As IntPtr
+    Private Declare Function ShowWindow Lib "user32.dll" ( _
+         ByVal hwnd As IntPtr, ByVal nCmdShow As Integer) As Integer
+
+    Public Liquidaciones As New List(Of cLiquidacion)
+
+    ''' <summary>
+    ''' An upper bound of 400 gives 401 slots, indexed 0 to 400.
+    ''' </summary>
+    Dim Matriz(400) As String
+    Dim MatrizANX(400) As String
+    Private ContadorANX As Integer
+    Dim MatrizCLA(400) As String
+    Dim ContadorCLA As Integer
+
+    Dim Contador As Integer
+
+    Dim MAil_EPS As Integer = 0
+    Dim MAil_FOLARICHI As Integer = 0
+    Dim MAil_SCTR As Integer = 0
+    Dim MAil_VIDALEY As Integer = 0
+    Dim MAil_ASISTENCIAMEDICA As Integer = 0
+    Dim MAil_RG_VEHICULAR As Integer = 0
+    Dim MAil_RG_GENERAL As Integer = 0
+    Dim MAil_RG_3D As Integer = 0
+    Dim MAil_RG_CASCOS As Integer = 0
+    Dim MAil_RG_CAUCION As Integer = 0
+    Dim MAil_RG_DANOS_PATRIMONIALES As Integer = 0
+    Dim MAil_RG_DESHONESTIDAD As Integer = 0
+    Dim MAil_RG_DOMICILIARIO As Integer = 0
+    Dim MAil_RG_INCENDIO As Integer = 0
+    Dim MAil_RG_MONTAJE_TODO_RIESGO_EAR As Integer = 0
+    Dim MAil_RG_MULTIRIESGO_NEGOCIOS As Integer = 0
+    Dim MAil_RG_RESPONSABILIDAD_CIVIL As Integer = 0
+    Dim MAil_RG_ROBO As Integer = 0
+    Dim MAil_RG_SOAT As Integer = 0
+    Dim MAil_RG_TODO_RIESGO_CONTRATISTAS_CAR As Integer = 0
+    Dim MAil_RG_TODO_RIESGO_CONTRATISTAS_TREC As Integer = 0
+    Dim MAil_RG_TRANSPORTE_EXPORTACION As Integer = 0
+    Dim MAil_RG_TRANSPORTE_IMPORTACION As Integer = 0
+    Dim MAil_RG_TRANSPORTE_NACIONAL As Integer = 0
+
+    Public vAPLICACION As String
+
+    Public vAMBIENTE As String = "PRODUCCION"
+    Public vDirectorioPDF As String = "C:\PELRETRA\"
+
+    ''' <summary>
+    ''' Windows Forms dialogs shown from Main run on a single-threaded apartment.
+    ''' </summary>
+    <STAThread()>
+    Sub Main()
+        Dim vUsuario As String = ""
+
+        vAPLICACION = "CONSOLA"
+        Dim i As IntPtr
+        i = GetConsoleWindow()
+        ' Hide the console window before processing so only the message boxes are seen.
+        ShowWindow(i, SW_HIDE)
+
+        ' The authorisation check runs for every environment value except DESARROLLO.
+        If vAMBIENTE = "DESARROLLO" Then
+        Else
+            If crypto.UsuarioActivo = False Then
+                ' An inactive user skips all processing and gets only the denial message.
+                GoTo Fin
+            End If
+        End If
+        '--------------------
+        PrincipalPELRETRA()
+        MsgBox("Acabo el proceso de PELRETRA - 2023.ENE", vbInformation)
+        ' Without this exit, a successful run would fall through into the denial message at Fin.
+        Exit Sub
+Fin:
+        MsgBox("Acceso denegado, comuniquese con sistemas", vbCritical)
+    End Sub
+
+    Sub Revisiontemporalarchivo()
+        Dim db As New StoreProcedure
+        Dim vPoliza As String
+        Dim vURLorigen As String
+        Dim tblDatos As New DataTable
+
+
+        vPoliza = "508509"
+        vURLorigen = "C:\SCANEADOSALIDA\" & "ES4481313-01 pol.PDF"
+
+        ' Any returned row means this attachment path is already registered for the policy.
+        tblDatos = db.ValidarRepetidoAdjunto(vPoliza, vURLorigen)
+        If tblDatos.Rows.Count > 0 Then
+            vPoliza = ""
+        End If
+
+    End Sub
+
+End Module
