@@ -6,8 +6,7 @@ Partial Module CiaRamoTipo
     ''' Module-level fields shared by every parser in this module and rewritten for each page. They
     ''' hold only the last page's values once a parse returns.
     ''' </summary>
-    Dim vPoliza As String, vFecIni As String, vFecFin As String, vPrima As String, vPrimaTOTAL As String,
-        vLIQ As String, vMoneda As String, vCliente As String, vRamo As String, vVariasPaginas As String
+    Dim vPoliza As String
 
     Public Sub MAPFRE_SCTR_SALUD_EXCLUSION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so a missing or unreadable file raises to the

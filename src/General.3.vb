@@ -134,9 +134,9 @@ Partial Module General
         End Try
     End Sub
 
-    Public Function PosicionCadena(ByVal PosIni As Integer, ByVal vTexto As String, ByVal Cadena As String) As Integer
+    Public Function PosicionCadena(ByVal PosIni As Integer, ByVal text As String, ByVal Cadena As String) As Integer
         PosicionCadena = 0
-        PosicionCadena = vTexto.IndexOf(Cadena, PosIni)
+        PosicionCadena = text.IndexOf(Cadena, PosIni)
         ' Returns the position just past the match, or -1 when it is not found. For example,
         ' "ab=cd" with "=" gives 3.
         If PosicionCadena > -1 Then PosicionCadena = PosicionCadena + Cadena.Length

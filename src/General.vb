@@ -85,6 +85,52 @@ Fin:
         MsgBox("Acceso denegado, comuniquese con sistemas", vbCritical)
     End Sub
 
+    ''' <summary>
+    ''' One run over the inbox vDirectorioPDF: classify every file, hand each classified file to
+    ''' its reader, add the spreadsheet attachments, record what the readers left in the
+    ''' database, move the files, quarantine the rest and mail the summary.
+    ''' </summary>
+    Public Sub PrincipalPELRETRA()
+        Dim HoraInicio As Date = Date.Now
+        cMtz_SP = -1 : cMtz_IA = -1 : cMtz_IAERROR = -1 : cMtz_SPMail = -1 : cMtz_IAMail = -1 : cMtz_Moverfiles = -1
+
+        CLASIFICAR(vDirectorioPDF)
+        For i As Integer = 0 To ContadorCLA
+            ' "CIA/RAMO/TIPO/LECTOR#,#creator#,#file"
+            Dim vEntrada() As String = Split(MatrizCLA(i), "#,#")
+            Dim vClase() As String = Split(vEntrada(0), "/")
+            Select Case vEntrada(0)
+                Case "MILAVAN/CORREO/CARTA" : LlamarLector("MILAVAN_CORREO_CARTA", vEntrada(2), vClase(2), vClase(0))
+                Case "MILAVAN/FACTURACION/XML" : LlamarLector("MILAVAN_XML", vEntrada(2), vClase(2), vClase(0))
+                Case Else : LlamarLector(vClase(3), vEntrada(2), vClase(2), vClase(0))
+            End Select
+        Next
+        CiaRamoTipo.AdjuntosExtras(vDirectorioPDF)
+
+        GrabarMatriz_SP()
+        GrabarMatriz_IA()
+        MoverArchivosPELRETRA(vDirectorioPDF)
+        MoverArchivosCUARENTENA(vDirectorioPDF)
+        EnvioCorreo(HoraInicio)
+        ActivaMailFacturacionXUsuario()
+    End Sub
+
+    ''' <summary>Calls the reader routine of that name, reader(file, TIPO, CIA). A reader that fails
+    ''' leaves its file in the inbox, and the run goes on with the next one.</summary>
+    Private Sub LlamarLector(vLector As String, vFilename As String, vTipodoc As String, xCia As String)
+        For Each tipo As Type In GetType(General).Assembly.GetTypes()
+            Dim metodo = tipo.GetMethod(vLector, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If metodo IsNot Nothing AndAlso metodo.GetParameters().Length = 3 Then
+                Try
+                    metodo.Invoke(Nothing, New Object() {vFilename, vTipodoc, xCia})
+                Catch ex As Reflection.TargetInvocationException
+                    Console.Error.WriteLine(vLector & " " & vFilename & ": " & ex.InnerException.Message)
+                End Try
+                Exit Sub
+            End If
+        Next
+    End Sub
+
     Sub Revisiontemporalarchivo()
         Dim db As New StoreProcedure
         Dim vPoliza As String

@@ -3,7 +3,6 @@ Imports iTextSharp.text.pdf
 Imports iTextSharp.text.pdf.parser
 
 Partial Module RH_VIDALEY
-    Dim posfin As Integer
 
     Public Sub RIMAC_VIDALEY_AJUSTENEGATIVO(vFilename As String, vTipodoc As String, xCia As String)
         Dim vTexto As String

@@ -4,7 +4,6 @@ Imports iTextSharp.text.pdf.parser
 Imports System.Text.RegularExpressions
 
 Partial Module RH_VIDALEY
-    Dim vCaracter As String
 
     Sub MAPFRE_VIDALEY_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
         ' The reader is opened outside the Try, so a missing or unreadable file throws to the

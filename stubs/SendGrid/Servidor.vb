@@ -1,0 +1,4 @@
+Module Servidor
+    Sub Main()
+    End Sub
+End Module
