@@ -95,6 +95,19 @@ Fin:
         cMtz_SP = -1 : cMtz_IA = -1 : cMtz_IAERROR = -1 : cMtz_SPMail = -1 : cMtz_IAMail = -1 : cMtz_Moverfiles = -1
 
         CLASIFICAR(vDirectorioPDF)
+        LeerClasificados()
+        CiaRamoTipo.AdjuntosExtras(vDirectorioPDF)
+
+        GrabarMatriz_SP()
+        GrabarMatriz_IA()
+        MoverArchivosPELRETRA(vDirectorioPDF)
+        MoverArchivosCUARENTENA(vDirectorioPDF)
+        EnvioCorreo(HoraInicio)
+        ActivaMailFacturacionXUsuario()
+    End Sub
+
+    ''' <summary>Hands each file that CLASIFICAR kept to its reader.</summary>
+    Public Sub LeerClasificados()
         For i As Integer = 0 To ContadorCLA
             ' "CIA/RAMO/TIPO/LECTOR#,#creator#,#file"
             Dim vEntrada() As String = Split(MatrizCLA(i), "#,#")
@@ -105,14 +118,6 @@ Fin:
                 Case Else : LlamarLector(vClase(3), vEntrada(2), vClase(2), vClase(0))
             End Select
         Next
-        CiaRamoTipo.AdjuntosExtras(vDirectorioPDF)
-
-        GrabarMatriz_SP()
-        GrabarMatriz_IA()
-        MoverArchivosPELRETRA(vDirectorioPDF)
-        MoverArchivosCUARENTENA(vDirectorioPDF)
-        EnvioCorreo(HoraInicio)
-        ActivaMailFacturacionXUsuario()
     End Sub
 
     ''' <summary>Calls the reader routine of that name, reader(file, TIPO, CIA). A reader that fails

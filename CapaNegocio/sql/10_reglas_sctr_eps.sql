@@ -1,0 +1,3 @@
+-- Classification rules of the SCTR (pension, health) and EPS readers of CiaRamoTipo*.vb.
+-- Columns: company as the reader records it, line, type, creator text needed ('' for any),
+-- words that must all stand in the text (separated by '|'), reader routine.

@@ -1,0 +1,3 @@
+-- Classification rules of the general-lines readers of RG_*.vb.
+-- Columns: company as the reader records it, line, type, creator text needed ('' for any),
+-- words that must all stand in the text (separated by '|'), reader routine.
