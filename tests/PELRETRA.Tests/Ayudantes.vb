@@ -58,4 +58,18 @@ Public Module Ayudantes
         End Using
     End Function
 
+    ''' <summary>Runs General.CLASIFICAR on the folder and hands what it kept to the readers
+    ''' (General.LeerClasificados), after emptying the matrices; returns the entries of
+    ''' MatrizCLA ("CIA/RAMO/TIPO/LECTOR#,#creator#,#file").</summary>
+    Public Function ClasificarYLeer(carpeta As String) As String()
+        ReiniciarMatrices()
+        PELRETRA.General.CLASIFICAR(carpeta)
+        Dim tipo = GetType(PELRETRA.General)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        Dim matriz = CType(tipo.GetField("MatrizCLA", flags).GetValue(Nothing), String())
+        Dim contador = CInt(tipo.GetField("ContadorCLA", flags).GetValue(Nothing))
+        PELRETRA.General.LeerClasificados()
+        Return matriz.Take(contador + 1).ToArray()
+    End Function
+
 End Module
