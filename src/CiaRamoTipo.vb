@@ -64,7 +64,7 @@ Partial Module CiaRamoTipo
                         vArchivo = IO.Path.GetFileName(Foundfile)
                         ' AndAlso checks the length first, and 29 is the least that Substring(20,
                         ' 9) needs. Shorter names never reach the Substring calls.
-                        If vArchivo.Length >= 29 AndAlso (vArchivo.Substring(0, 11) = "MILAVAN Y_" And vArchivo.Substring(20, 9) = "POBLACION") Then
+                        If vArchivo.Length >= 29 AndAlso (vArchivo.Substring(0, 10) = "MILAVAN Y_" And vArchivo.Substring(20, 9) = "POBLACION") Then
                             VCia = "RIMAC"
                             ' The file name still carries its 4-character ".CSV" extension, so the
                             ' last 11 characters are 7 for the settlement plus the extension. For
