@@ -76,7 +76,7 @@ CREATE TABLE IF NOT EXISTS movimiento (
     interes         numeric(18,2),
     prima_poliza    numeric(18,2),
     usuario         varchar(50),
-    carta_remesa    varchar(20) NOT NULL,
+    carta_remesa    varchar(20) NOT NULL DEFAULT nextval('carta_remesa_seq')::text,
     fecha           timestamp NOT NULL DEFAULT now(),
     UNIQUE (poliza, liquidacion)
 );
