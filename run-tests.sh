@@ -6,6 +6,8 @@ set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
 export MONO_IOMAP=all
+# The broker's documents and machines are Peruvian: dates dd/MM/yyyy, amounts 1,234.56.
+export LANG=es_PE.UTF-8 DOTNET_CLI_UI_LANGUAGE=en
 
 if ! command -v mono >/dev/null || ! command -v pg_ctlcluster >/dev/null || ! command -v xvfb-run >/dev/null \
    || ! command -v cert-sync >/dev/null || ! command -v gcc >/dev/null || ! command -v openssl >/dev/null; then
