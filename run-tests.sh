@@ -29,6 +29,36 @@ for f in CapaNegocio/sql/*.sql; do
   PGPASSWORD=pelretra psql -q -h localhost -U pelretra -d pelretra -v ON_ERROR_STOP=1 -f "$f"
 done
 
+# Mail: the SendGrid stand-in (stubs/SendGrid) on loopback port 587, serving TLS with a
+# self-signed certificate for localhost (made once into .cert/). It keeps every message it
+# is given in .mail/; the tests read that folder from PELRETRA_MAIL_DIR. It is stopped when
+# the script ends.
+CERT=$ROOT/.cert
+if [ ! -f "$CERT/cert.p12" ]; then
+  mkdir -p "$CERT"
+  # The subject is new each time: Mono finds a trusted root by its subject, and an older
+  # "CN=localhost" left in its store would be taken instead of this one.
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 \
+    -subj "/O=PELRETRA mail stand-in $(date +%s)/CN=localhost" \
+    -addext subjectAltName=DNS:localhost -keyout "$CERT/key.pem" -out "$CERT/cert.pem" 2>/dev/null
+  openssl pkcs12 -export -legacy -in "$CERT/cert.pem" -inkey "$CERT/key.pem" \
+    -out "$CERT/cert.p12" -passout pass:standin
+fi
+# cert-sync makes Mono's store hold the certificates it is given (the system's plus ours)
+# and drops the others when it has nothing to add.
+cat /etc/ssl/certs/ca-certificates.crt "$CERT/cert.pem" > "$CERT/bundle.pem"
+cert-sync --quiet "$CERT/bundle.pem"
+dotnet build stubs/SendGrid/SendGridStandIn.vbproj
+if (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then echo "port 587 is already in use" >&2; exit 1; fi
+export PELRETRA_MAIL_DIR=$ROOT/.mail/
+mkdir -p "$PELRETRA_MAIL_DIR"
+rm -f "$PELRETRA_MAIL_DIR"*.eml
+mono stubs/SendGrid/bin/Debug/net48/SendGridStandIn.exe "$PELRETRA_MAIL_DIR" "$CERT/cert.p12" standin &
+MAIL_PID=$!
+trap 'kill "$MAIL_PID" 2>/dev/null || true' EXIT
+for i in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 1; done
+kill -0 "$MAIL_PID" 2>/dev/null || { echo "the mail stand-in did not start" >&2; exit 1; }
+
 dotnet build PELRETRA.slnx
 
 dotnet test tests/PELRETRA.Tests/PELRETRA.Tests.vbproj --no-build

@@ -59,7 +59,7 @@ Module Correo
                     envios.Port = 587
                     envios.EnableSsl = True
                 Case "SENDGRID"
-                    envios.Host = "smtp.sendgrid.net"
+                    envios.Host = System.Configuration.ConfigurationManager.AppSettings("SENDGRID")
                     envios.Port = 587
                     envios.EnableSsl = True
             End Select
@@ -115,7 +115,7 @@ Module Correo
                     envios.Port = 587
                     envios.EnableSsl = True
                 Case "SENDGRID"
-                    envios.Host = "smtp.sendgrid.net"
+                    envios.Host = System.Configuration.ConfigurationManager.AppSettings("SENDGRID")
                     envios.Port = 587
                     envios.EnableSsl = True
             End Select
