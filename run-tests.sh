@@ -10,9 +10,10 @@ export MONO_IOMAP=all
 export LANG=es_PE.UTF-8 DOTNET_CLI_UI_LANGUAGE=en
 
 if ! command -v mono >/dev/null || ! command -v pg_ctlcluster >/dev/null || ! command -v xvfb-run >/dev/null \
-   || ! command -v cert-sync >/dev/null || ! command -v gcc >/dev/null || ! command -v openssl >/dev/null; then
+   || ! command -v cert-sync >/dev/null || ! command -v gcc >/dev/null || ! command -v openssl >/dev/null \
+   || [ ! -f /usr/share/fonts/truetype/dejavu/DejaVuSans.ttf ]; then
   apt-get update
-  DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete ca-certificates-mono xvfb postgresql gcc openssl
+  DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete ca-certificates-mono xvfb postgresql gcc openssl fonts-dejavu-core
 fi
 
 # PostgreSQL: a fresh database with the schema, its rows and the classification rules.

@@ -2,7 +2,6 @@ Imports System.Configuration
 Imports Npgsql
 Imports UglyToad.PdfPig.Core
 Imports UglyToad.PdfPig.Content
-Imports UglyToad.PdfPig.Fonts.Standard14Fonts
 Imports UglyToad.PdfPig.Writer
 
 ' The program keeps its state in module fields, so the tests run one at a time.
@@ -12,11 +11,12 @@ Imports UglyToad.PdfPig.Writer
 Public Module Ayudantes
 
     ''' <summary>Writes a PDF whose pages hold the given lines (one line per vbLf) and whose
-    ''' Creator is the given text (Nothing: no Creator entry).</summary>
+    ''' Creator is the given text (Nothing: no Creator entry). The font is DejaVu Sans: PdfPig's
+    ''' standard-14 Helvetica cannot write ó, Ñ, ° or º, which the readers look for.</summary>
     Public Sub CrearPdf(ruta As String, creador As String, ParamArray paginas() As String)
         Dim builder As New PdfDocumentBuilder()
         If creador IsNot Nothing Then builder.DocumentInformation.Creator = creador
-        Dim fuente = builder.AddStandard14Font(Standard14Font.Helvetica)
+        Dim fuente = builder.AddTrueTypeFont(File.ReadAllBytes("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf"))
         For Each pagina In paginas
             Dim page = builder.AddPage(PageSize.A4)
             Dim y As Double = 800
