@@ -344,7 +344,7 @@ Partial Module RH_VIDALEY
                 vRamo = "VIDA LEY"
                 If vTexto.IndexOf("CONSTANCIA DE ENDOSO") > -1 Then
                     posini = PosicionCadena(0, vTexto, "TRAMITE")
-                    posini = PosicionCadena(0, vTexto, ":")
+                    posini = PosicionCadena(posini, vTexto, ":")
                     posfin = vTexto.IndexOf(vbLf, posini)
                     vLIQ = vTexto.Substring(posini, posfin - posini).Trim
                     ' The policy is taken after the first "|" on the page.

@@ -181,7 +181,7 @@ Partial Module RH_VIDALEY
                 currentText = PdfTextExtractor.GetTextFromPage(reader, page, strategy)
 
                 InicializaVariables()
-                vRamo = "Vida Ley"
+                vRamo = "VIDA LEY"
 
                 If currentText.IndexOf("CONSTANCIA N°") > -1 Then
                     posini = currentText.IndexOf("CONSTANCIA N°")
