@@ -429,7 +429,7 @@ Partial Module CiaRamoTipo
                     ' page must start with it.
                     vLIQ = chunk.Substring(0, 10).Trim
                     vLIQ = CDate(vLIQ).ToString("MMMM").ToUpper.Substring(0, 3)
-                    vLIQ = vLIQ & " " & chunk.Substring(5, 4).Trim
+                    vLIQ = vLIQ & " " & chunk.Substring(6, 4).Trim
 
                     ' "Nº" is two characters, and +3 also skips the space after it.
                     posini = chunk.IndexOf("Nº") + 3
