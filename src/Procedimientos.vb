@@ -422,7 +422,7 @@ L0:         xlBook.Close()
 
     '* Funcion para poner el tiempo en Minuto, Segundo y milisegundo
     Public Function sTiempo(dInicio As Date, dFin As Date) As String
-        Dim milisegundo As String = dInicio.Subtract(dFin).Milliseconds.ToString
+        Dim milisegundo As String = dFin.Subtract(dInicio).Milliseconds.ToString
         Dim sMinut As String = DateDiff(DateInterval.Minute, dInicio, dFin)
         Dim sSeg As String = DateDiff(DateInterval.Second, dInicio, dFin)
         sTiempo = Format((DateDiff("s", dInicio, dFin) \ 60) Mod 60, "00") & ":" & Format(DateDiff("s", dInicio, dFin) Mod 60, "00") & " " & milisegundo

@@ -6,8 +6,7 @@
 -- within the creator-named group and within the group without creator).
 
 INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
- -- POSITIVA (CiaRamoTipo.9): the joint constancia carries both "Póliza" and "Contrato".
- ('POSITIVA', 'SALUDPENSION', 'CONSTANCIA', '', 'POSITIVA|CONSTANCIA|Póliza|Contrato|VIGENCIA:', 'POSITIVA_SCTR_SALUDPENSION_CONSTANCIA'),
+ -- POSITIVA (CiaRamoTipo.9); its joint constancia rule stands in 10_, before the pension constancia rule.
  ('POSITIVA', 'SALUD', 'CONSTANCIA', '', 'POSITIVA|CONSTANCIA|Contrato|VIGENCIA:', 'POSITIVA_SCTR_SALUD_CONSTANCIA'),
 
  -- PROTECTA (CiaRamoTipo.9)
