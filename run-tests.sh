@@ -6,8 +6,6 @@ set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
 export MONO_IOMAP=all
-# The broker's documents and machines are Peruvian: dates dd/MM/yyyy, amounts 1,234.56.
-export LANG=es_PE.UTF-8 DOTNET_CLI_UI_LANGUAGE=en
 
 if ! command -v mono >/dev/null || ! command -v pg_ctlcluster >/dev/null || ! command -v xvfb-run >/dev/null \
    || ! command -v cert-sync >/dev/null || ! command -v gcc >/dev/null || ! command -v openssl >/dev/null \
@@ -60,6 +58,8 @@ trap 'kill "$MAIL_PID" 2>/dev/null || true' EXIT
 for i in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 1; done
 kill -0 "$MAIL_PID" 2>/dev/null || { echo "the mail stand-in did not start" >&2; exit 1; }
 
+# The broker's documents and machines are Peruvian: dates dd/MM/yyyy, amounts 1,234.56.
+export LANG=es_PE.UTF-8 DOTNET_CLI_UI_LANGUAGE=en
 dotnet build PELRETRA.slnx
 
 dotnet test tests/PELRETRA.Tests/PELRETRA.Tests.vbproj --no-build
