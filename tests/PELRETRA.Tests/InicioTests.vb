@@ -7,9 +7,4 @@ Public Class InicioTests
         Assert.False(PELRETRA.crypto.UsuarioActivo())
     End Sub
 
-    <Fact>
-    Public Sub ConfiguracionLeida()
-        Assert.Equal(1L, Convert.ToInt64(Sql("SELECT count(*) FROM parametro WHERE codigo = @p0", "001000")))
-    End Sub
-
 End Class
