@@ -50,6 +50,19 @@ Public Class ClasificacionTests
     End Sub
 
     <Fact>
+    Public Sub NingunaReglaQuedaTapadaPorOtra()
+        ' A text holding just a rule's words, from a creator holding just its creator text, must
+        ' reach that rule's reader: an earlier rule whose words and creator fit too would hide it.
+        Dim reglas As New List(Of String())
+        Using cn = Conexion(), cmd As New NpgsqlCommand("SELECT tipo, creador, palabras, lector FROM pelretra_regla", cn), dr = cmd.ExecuteReader()
+            While dr.Read() : reglas.Add({dr.GetString(0), dr.GetString(1), dr.GetString(2), dr.GetString(3)}) : End While
+        End Using
+        Dim clasificador As New CapaNegocio.Pelretra
+        Dim tapadas = reglas.Where(Function(r) Not clasificador.Pelretra_Clasificacion_PorTipo(r(2).Replace("|", vbLf), If(r(1) = "", "Desconocido", r(1)), r(0)).EndsWith("/" & r(3))).Select(Function(r) r(3) & " (" & r(2) & ")").ToList()
+        Assert.True(tapadas.Count = 0, "rules hidden by an earlier one: " & String.Join("; ", tapadas))
+    End Sub
+
+    <Fact>
     Public Sub RecorridoCompleto()
         Dim buzon = Environment.GetEnvironmentVariable("PELRETRA_MAIL_DIR")
         Assert.False(String.IsNullOrEmpty(buzon), "the mail stand-in is not running (PELRETRA_MAIL_DIR)")
