@@ -5,6 +5,8 @@
 ''' </summary>
 Public Class StoreProcedure
 
+    Private ReadOnly registro As New Poliza
+
     Private Const Movimiento As String = "INSERT INTO movimiento (poliza, tipo, liquidacion, fecha_desde, fecha_hasta, prima, prima_total, moneda, " &
         "tiene_emision, ramo, financiado, inicial, nro_cupon, importe_primera_letra, fecha_vencimiento, suma_asegurada, observacion, interes, " &
         "prima_poliza, usuario) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15, @p16, @p17, " &
@@ -49,7 +51,7 @@ Public Class StoreProcedure
     Private Function Registrar(ByRef carta As String, ParamArray valores() As Object) As String
         Dim poliza As String = valores(0), liquidacion As String = valores(2)
         carta = ""
-        If Datos.Escalar("SELECT 1 FROM poliza WHERE poliza = @p0", poliza) Is Nothing Then Return "No existe la póliza " & poliza
+        If registro.ExistePoliza(poliza) = "NO" Then Return "No existe la póliza " & poliza
         If Datos.Escalar("SELECT 1 FROM movimiento WHERE poliza = @p0 AND liquidacion = @p1", poliza, liquidacion) IsNot Nothing Then
             Return "Existe el número de liquidación " & liquidacion & " en la póliza " & poliza
         End If
@@ -59,7 +61,7 @@ Public Class StoreProcedure
 
     ''' <summary>Gives a registered policy its new number (its movements and attachments follow).</summary>
     Public Function Renumera(polizaAnterior As String, polizaNueva As String) As String
-        If Datos.Escalar("SELECT 1 FROM poliza WHERE poliza = @p0", polizaAnterior) Is Nothing Then Return "No existe la póliza " & polizaAnterior
+        If registro.ExistePoliza(polizaAnterior) = "NO" Then Return "No existe la póliza " & polizaAnterior
         Return Renombrar(polizaAnterior, polizaNueva)
     End Function
 
@@ -73,7 +75,7 @@ Public Class StoreProcedure
 
     Private Function Renombrar(anterior As String, nueva As String) As String
         If anterior = nueva Then Return "OK"
-        If Datos.Escalar("SELECT 1 FROM poliza WHERE poliza = @p0", nueva) IsNot Nothing Then Return "Ya existe la póliza " & nueva
+        If registro.ExistePoliza(nueva) = "SI" Then Return "Ya existe la póliza " & nueva
         Datos.Ejecutar("UPDATE poliza SET poliza = @p1 WHERE poliza = @p0", anterior, nueva)
         Return "OK"
     End Function
@@ -94,7 +96,7 @@ Public Class StoreProcedure
     Private Function Adjuntar(ByRef id As String, poliza As String, codigo As String, descripcion As String, clasificacion As String,
                               archivo As String, ambiente As String, usuario As String) As String
         id = ""
-        If Datos.Escalar("SELECT 1 FROM poliza WHERE poliza = @p0", poliza) Is Nothing Then Return "No existe la póliza " & poliza
+        If registro.ExistePoliza(poliza) = "NO" Then Return "No existe la póliza " & poliza
         If Not IO.File.Exists(archivo) Then Return "No existe el archivo " & archivo
         If ValidarRepetidoAdjunto(poliza, archivo).Rows.Count > 0 Then Return "El archivo " & IO.Path.GetFileName(archivo) & " ya está adjunto a la póliza " & poliza
         id = CStr(Datos.Escalar("INSERT INTO adjunto (poliza, codigo, descripcion, clasificacion, narchivo, ruta, adjunto, ambiente, usuario) " &

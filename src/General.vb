@@ -92,7 +92,7 @@ Fin:
     ''' </summary>
     Public Sub PrincipalPELRETRA()
         Dim HoraInicio As Date = Date.Now
-        cMtz_SP = -1 : cMtz_IA = -1 : cMtz_IAERROR = -1 : cMtz_SPMail = -1 : cMtz_IAMail = -1 : cMtz_Moverfiles = -1
+        VaciarMatrices()
 
         CLASIFICAR(vDirectorioPDF)
         LeerClasificados()
@@ -104,6 +104,11 @@ Fin:
         MoverArchivosCUARENTENA(vDirectorioPDF)
         EnvioCorreo(HoraInicio)
         ActivaMailFacturacionXUsuario()
+    End Sub
+
+    ''' <summary>Empties the matrices of Procedimientos: -1 means empty, the first entry goes to 0.</summary>
+    Public Sub VaciarMatrices()
+        cMtz_SP = -1 : cMtz_IA = -1 : cMtz_IAERROR = -1 : cMtz_SPMail = -1 : cMtz_IAMail = -1 : cMtz_Moverfiles = -1
     End Sub
 
     ''' <summary>Hands each file that CLASIFICAR kept to its reader.</summary>
