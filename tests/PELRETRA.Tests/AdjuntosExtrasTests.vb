@@ -34,7 +34,7 @@ Public Class AdjuntosExtrasTests
 
     <Fact>
     Public Sub ListasDeAfiliadosXlsPorSuCabecera()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Dim carpeta = CarpetaNueva()
         Dim conD1 = carpeta & "nro.xls", conA1 = carpeta & "apellidos.xls"
         CrearXls(conD1, "D1", "nro_poliza", "D2", 12345678.0)
@@ -52,7 +52,7 @@ Public Class AdjuntosExtrasTests
 
     <Fact>
     Public Sub ListasDePoblacionCsvYXlsmPorSuNombre()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Dim carpeta = CarpetaNueva()
         ' Prefix (11), policy (8), separator, "POBLACION" from index 20, settlement (7), extension.
         Dim csv = carpeta & "MILAVAN Y__1234567 _POBLACION2024-01.CSV", xlsm = carpeta & "P_12345_X.xlsm"

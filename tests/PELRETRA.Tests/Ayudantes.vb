@@ -1,5 +1,3 @@
-Imports System.Configuration
-Imports Npgsql
 Imports UglyToad.PdfPig.Core
 Imports UglyToad.PdfPig.Content
 Imports UglyToad.PdfPig.Writer
@@ -35,34 +33,28 @@ Public Module Ayudantes
         Return ruta & Path.DirectorySeparatorChar
     End Function
 
-    ''' <summary>Empties every matrix counter of Procedimientos (-1 means empty).</summary>
-    Public Sub ReiniciarMatrices()
-        Procedimientos.cMtz_SP = -1 : Procedimientos.cMtz_IA = -1 : Procedimientos.cMtz_IAERROR = -1
-        Procedimientos.cMtz_SPMail = -1 : Procedimientos.cMtz_IAMail = -1 : Procedimientos.cMtz_Moverfiles = -1
-    End Sub
-
-    Public Function Conexion() As NpgsqlConnection
-        Dim cn As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("CapaNegocio").ConnectionString)
-        cn.Open()
-        Return cn
-    End Function
-
     ''' <summary>Runs SQL with parameters @p0, @p1, ... and returns the first column of the first row.</summary>
     Public Function Sql(texto As String, ParamArray valores() As Object) As Object
-        Using cn = Conexion(), cmd As New NpgsqlCommand(texto, cn)
-            For i = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, If(valores(i), DBNull.Value))
-            Next
-            Dim r = cmd.ExecuteScalar()
-            Return If(TypeOf r Is DBNull, Nothing, r)
-        End Using
+        Return CapaNegocio.Datos.Escalar(texto, valores)
     End Function
+
+    ''' <summary>A matrix row with "|" between fields and "PDF" for the document's path.</summary>
+    Public Function Campos(fila As String, ruta As String) As String
+        Return fila.Replace(ruta, "PDF").Replace("#,#", "|")
+    End Function
+
+    ''' <summary>Records the SP rows the readers left, as user ADMIN, and checks the first was recorded.</summary>
+    Public Sub GrabarComoAdmin()
+        PELRETRA.crypto.vUSUARIO_SACS = "ADMIN"
+        PELRETRA.General.GrabarMatriz_SP()
+        Assert.EndsWith("OK", Procedimientos.vMtz_SPMail(0))
+    End Sub
 
     ''' <summary>Runs General.CLASIFICAR on the folder and hands what it kept to the readers
     ''' (General.LeerClasificados), after emptying the matrices; returns the entries of
     ''' MatrizCLA ("CIA/RAMO/TIPO/LECTOR#,#creator#,#file").</summary>
     Public Function ClasificarYLeer(carpeta As String) As String()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         PELRETRA.General.CLASIFICAR(carpeta)
         Dim tipo = GetType(PELRETRA.General)
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static

@@ -28,7 +28,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub RenovacionGrabadaConCartaRemesaYNuevaVigencia()
         Dim p = NuevaPoliza()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p, "L1")
         General.GrabarMatriz_SP()
         Assert.Equal(0, cMtz_SPMail)
@@ -41,7 +41,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub LiquidacionRepetidaSeInformaSinPasarAErrores()
         Dim p = NuevaPoliza()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p, "L1")
         Fila(p, "L1")
         General.GrabarMatriz_SP()
@@ -54,7 +54,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub InclusionYAjusteGrabadosSinMoverLaVigencia()
         Dim p = NuevaPoliza()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p, "I1", "INCLUSION")
         Fila(p, "A1", "AJUSTE NEGATIVO")
         General.GrabarMatriz_SP()
@@ -67,7 +67,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub PolizaAnteriorSeRenumeraAntesDeRenovar()
         Dim p = NuevaPoliza(), nueva = p & "N"
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p & "//" & nueva, "L1")
         General.GrabarMatriz_SP()
         Assert.Equal(nueva, Reporte(0)(3))
@@ -81,7 +81,7 @@ Public Class CapaNegocioTests
         Dim p = NuevaPoliza(), ocupada = NuevaPoliza()
         Dim archivo = CarpetaNueva() & "R_L1.pdf"
         File.WriteAllBytes(archivo, New Byte() {1, 2, 3})
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p & "//" & ocupada, "L1")
         LlenaMatriz_IA(p & "//" & ocupada, "L1", "LIQ", "L1", archivo, "PDF", "VIDA LEY", "RIMAC")
         General.GrabarMatriz_SP()
@@ -98,7 +98,7 @@ Public Class CapaNegocioTests
     Public Sub SoatDeLaPlacaTomaElNumeroNuevo()
         Dim placa = Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim p = NuevaPoliza("SOAT", placa), nueva = p & "S"
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(nueva, "L1", ramo:="SOAT", obs:="PLACA:" & placa & "//")
         General.GrabarMatriz_SP()
         Assert.Equal("OK", Reporte(0)(7))
@@ -109,7 +109,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub FilaInvalidaSeReportaYNoSeGraba()
         Dim p = NuevaPoliza()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Fila(p, "L1", moneda:="")
         General.GrabarMatriz_SP()
         Assert.Equal("R_L1.pdf / Moneda: Vacia ", Reporte(0)(7))
@@ -121,7 +121,7 @@ Public Class CapaNegocioTests
         Dim p = NuevaPoliza()
         Dim archivo = CarpetaNueva() & "P_" & p & ".pdf"
         File.WriteAllBytes(archivo, New Byte() {7, 8, 9})
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         LlenaMatriz_IA(p, "L1", "LIQ", "L1", archivo, "PDF", "VIDA LEY", "RIMAC")
         General.GrabarMatriz_IA()
         Assert.Equal(New Byte() {7, 8, 9}, Sql("SELECT adjunto FROM adjunto WHERE poliza = @p0", p))
@@ -139,7 +139,7 @@ Public Class CapaNegocioTests
         Dim p = NuevaPoliza()
         Dim archivo = CarpetaNueva() & "C_" & p & ".pdf"
         File.WriteAllBytes(archivo, New Byte() {1})
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         LlenaMatriz_IA(p, "C1", "CARTA", "COBRANZA", archivo, "PDF", "CORREO", "MILAVAN")
         General.GrabarMatriz_IA()
         Assert.Equal("COBRANZA", Sql("SELECT clasificacion FROM adjunto WHERE poliza = @p0", p))
@@ -149,7 +149,7 @@ Public Class CapaNegocioTests
     Public Sub ArchivosMovidosALiqYAnxConAuditoria()
         Dim carpeta = CarpetaNueva(), liq = Guid.NewGuid().ToString("N") & ".pdf", anx = Guid.NewGuid().ToString("N") & ".pdf"
         File.WriteAllText(carpeta & liq, "l") : File.WriteAllText(carpeta & anx, "a")
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         LlenaMatriz_Moverfiles(carpeta & liq, "LIQ")
         LlenaMatriz_Moverfiles(carpeta & anx, "CONDICIONES")
         crypto.vUSUARIO_SACS = "oper01"
@@ -163,7 +163,7 @@ Public Class CapaNegocioTests
     <Fact>
     Public Sub LasBanderasDeRamoLleganAMailFacturacion()
         Sql("UPDATE mail_facturacion SET pendiente = false, valor = ''")
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         LlenaMatriz_SPMAIL("RIMAC", "TREC", "CLIENTE", "1", "0", "L1", "501", "OK")
         LlenaMatriz_SPMAIL("RIMAC", "TREC", "CLIENTE", "2", "0", "L2", "502", "OK")
         General.AsignarRamos_paraMail("TREC")

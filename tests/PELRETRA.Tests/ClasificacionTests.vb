@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports Npgsql
 
 ''' <summary>Classification (General.CLASIFICAR over table pelretra_regla) and a whole run.</summary>
 Public Class ClasificacionTests
@@ -31,10 +30,7 @@ Public Class ClasificacionTests
     Public Sub CadaReglaTieneLectorYCadaLectorSuRegla()
         Dim programa = GetType(PELRETRA.General).Assembly
         Dim publicos = BindingFlags.Public Or BindingFlags.Static
-        Dim lectores As New List(Of String)
-        Using cn = Conexion(), cmd As New NpgsqlCommand("SELECT DISTINCT lector FROM pelretra_regla", cn), dr = cmd.ExecuteReader()
-            While dr.Read() : lectores.Add(dr.GetString(0)) : End While
-        End Using
+        Dim lectores = CapaNegocio.Datos.Tabla("SELECT DISTINCT lector FROM pelretra_regla").AsEnumerable().Select(Function(r) r.Field(Of String)(0)).ToList()
 
         Dim sinRutina = lectores.Where(Function(l) Not programa.GetTypes().Any(Function(t) t.GetMethods(publicos).Any(Function(m) m.Name = l And m.GetParameters().Length = 3)))
         Assert.True(Not sinRutina.Any(), "rules naming no reader: " & String.Join(", ", sinRutina))
@@ -53,10 +49,7 @@ Public Class ClasificacionTests
     Public Sub NingunaReglaQuedaTapadaPorOtra()
         ' A text holding just a rule's words, from a creator holding just its creator text, must
         ' reach that rule's reader: an earlier rule whose words and creator fit too would hide it.
-        Dim reglas As New List(Of String())
-        Using cn = Conexion(), cmd As New NpgsqlCommand("SELECT tipo, creador, palabras, lector FROM pelretra_regla", cn), dr = cmd.ExecuteReader()
-            While dr.Read() : reglas.Add({dr.GetString(0), dr.GetString(1), dr.GetString(2), dr.GetString(3)}) : End While
-        End Using
+        Dim reglas = CapaNegocio.Datos.Tabla("SELECT tipo, creador, palabras, lector FROM pelretra_regla").AsEnumerable().Select(Function(r) r.ItemArray.Cast(Of String)().ToArray())
         Dim clasificador As New CapaNegocio.Pelretra
         Dim tapadas = reglas.Where(Function(r) Not clasificador.Pelretra_Clasificacion_PorTipo(r(2).Replace("|", vbLf), If(r(1) = "", "Desconocido", r(1)), r(0)).EndsWith("/" & r(3))).Select(Function(r) r(3) & " (" & r(2) & ")").ToList()
         Assert.True(tapadas.Count = 0, "rules hidden by an earlier one: " & String.Join("; ", tapadas))

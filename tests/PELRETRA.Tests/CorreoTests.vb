@@ -34,7 +34,7 @@ Public Class CorreoTests
 
     <Fact>
     Public Sub ResumenDeLaCorrida()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         PELRETRA.crypto.vUSUARIO_SACS = "OPER04"
         Procedimientos.LlenaMatriz_SPMAIL("RIMAC", "VEHICULOS", "CLIENTE B", "P-2", "7", "LIQ-2", "CR-2", "Renovada")
         Procedimientos.LlenaMatriz_SPMAIL("PACIFICO", "SALUD", "CLIENTE A", "P-1", "3", "LIQ-1", "CR-1", "Renovada")

@@ -13,11 +13,6 @@ Public Class LectoresGeneralesTests
         Return Assert.Single(ClasificarYLeer(carpeta))
     End Function
 
-    ''' <summary>A matrix row with "|" between fields and "PDF" for the file's path.</summary>
-    Private Function Campos(fila As String) As String
-        Return fila.Replace(ruta, "PDF").Replace("#,#", "|")
-    End Function
-
     ''' <summary>A fresh policy row (and no movements) for each number; the first gets the values.</summary>
     Private Sub Poliza(cia As String, ramo As String, placa As String, ParamArray numeros() As String)
         For Each numero In numeros
@@ -29,9 +24,7 @@ Public Class LectoresGeneralesTests
 
     ''' <summary>Records the SP rows; returns the premium recorded for that policy and settlement.</summary>
     Private Function Grabar(poliza As String, liquidacion As String) As Decimal
-        PELRETRA.crypto.vUSUARIO_SACS = "ADMIN"
-        PELRETRA.General.GrabarMatriz_SP()
-        Assert.EndsWith("OK", Procedimientos.vMtz_SPMail(0))
+        GrabarComoAdmin()
         Return Sql("SELECT prima FROM movimiento WHERE poliza = @p0 AND liquidacion = @p1", poliza, liquidacion)
     End Function
 
@@ -43,7 +36,7 @@ Public Class LectoresGeneralesTests
             "Cliente : EMPRESA UNO SAC" & vbLf & "Vigencia : 03/01/2024 al 03/01/2025" & vbLf & "Póliza : 4400101" & vbLf &
             "Moneda : Soles" & vbLf & "Prima Comercial + IGV" & vbLf & "118.00" & vbLf & "fin")
         Assert.StartsWith("PACIFICO/ACCIDENTE PERSONAL/RENOVACION/PACIFICO_ACCPERSON_RENOVACION_HPExstream#,#", e)
-        Assert.Equal("4400101|03/01/2024|03/01/2025|118.00||7700101|SOL|NO|PDF|EMPRESA UNO SAC|RENOVACION|ACCIDENTE PERSONAL|PACIFICO|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400101|03/01/2024|03/01/2025|118.00||7700101|SOL|NO|PDF|EMPRESA UNO SAC|RENOVACION|ACCIDENTE PERSONAL|PACIFICO|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(118D, Grabar("4400101", "7700101"))
     End Sub
 
@@ -55,8 +48,8 @@ Public Class LectoresGeneralesTests
             "Vigencia de Póliza:  Desde 03 / 01 / 2024  Hasta  03 / 01 / 2025" & vbLf & "Póliza No. 4400201" & vbLf &
             "Prima Comercial (Incluyen IGV):    250.00 Soles" & vbLf & "fin")
         Assert.StartsWith("RIMAC/VIDA EN GRUPO/RENOVACION/RIMAC_VIDAENGRUPO_RENOVACION#,#", e)
-        Assert.Equal("4400201|03/01/2024|03/01/2025|250.00||7700201|SOL|NO|PDF|EMPRESA DOS SAC|RENOVACION|VIDA EN GRUPO|RIMAC|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0)))
-        Assert.Equal("4400201|7700201|LIQ|7700201|PDF|PDF|VIDA EN GRUPO|RIMAC", Campos(Procedimientos.vMtz_IA(0)))
+        Assert.Equal("4400201|03/01/2024|03/01/2025|250.00||7700201|SOL|NO|PDF|EMPRESA DOS SAC|RENOVACION|VIDA EN GRUPO|RIMAC|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
+        Assert.Equal("4400201|7700201|LIQ|7700201|PDF|PDF|VIDA EN GRUPO|RIMAC", Campos(Procedimientos.vMtz_IA(0), ruta))
         Assert.Equal(250D, Grabar("4400201", "7700201"))
     End Sub
 
@@ -70,7 +63,7 @@ Public Class LectoresGeneralesTests
             "Prima Comercial 500.00" & vbLf & "Intereses 0.00" & vbLf & "Plan de pago : CONTADO" & vbLf & "fin",
             "Características del Vehículo Asegurado" & vbLf & "Marca TOYOTA" & vbLf & "Modelo YARIS" & vbLf & "Placa ABC123 Año 2020" & vbLf & "fin")
         Assert.StartsWith("PACIFICO/VEHICULOS/RENOVACION/PACIFICO_VEHICULO_RENOVACION_HPExstream#,#", e)
-        Assert.Equal("4400300//4400301|03/01/2024|03/01/2025|500.00||7700301|DOL|SI|PDF|EMPRESA TRES SAC|RENOVACION|VEHICULOS|PACIFICO|N|0|0|0|01/01/1900||TOYOTA/YARIS/ABC123/CONTADO|0.00|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400300//4400301|03/01/2024|03/01/2025|500.00||7700301|DOL|SI|PDF|EMPRESA TRES SAC|RENOVACION|VEHICULOS|PACIFICO|N|0|0|0|01/01/1900||TOYOTA/YARIS/ABC123/CONTADO|0.00|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(500D, Grabar("4400301", "7700301"))
         Assert.Null(Sql("SELECT poliza FROM poliza WHERE poliza = @p0", "4400300"))
     End Sub
@@ -84,7 +77,7 @@ Public Class LectoresGeneralesTests
             "EMPRESA CUATRO SAC" & vbLf & "Desde Desde" & vbLf & "03/01/2024 12:00" & vbLf & "Hasta Hasta" & vbLf & "03/01/2025 12:00" & vbLf &
             "Categoría / Uso" & vbLf & "M1 PARTICULAR" & vbLf & "S/ 95.00" & vbLf & "fin")
         Assert.StartsWith("MAPFRE/SOAT/RENOVACION/MAPFRE_SOAT_RENOVACION#,#", e)
-        Assert.Equal("4400401|03/01/2024|03/01/2025|95.00||SOAT-4400401|SOL|NO|PDF|EMPRESA CUATRO SAC|RENOVACION|SOAT|MAPFRE|N|0|0|0|01/01/1900|0|PLACA:XYZ789//Categoría:M1 PARTICULAR|0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400401|03/01/2024|03/01/2025|95.00||SOAT-4400401|SOL|NO|PDF|EMPRESA CUATRO SAC|RENOVACION|SOAT|MAPFRE|N|0|0|0|01/01/1900|0|PLACA:XYZ789//Categoría:M1 PARTICULAR|0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(95D, Grabar("4400401", "SOAT-4400401"))
         Assert.Null(Sql("SELECT poliza FROM poliza WHERE poliza = @p0", "4400400"))
     End Sub
@@ -98,7 +91,7 @@ Public Class LectoresGeneralesTests
             "Prima Neta de Depósito: US$ 300.00" & vbLf & "fin",
             "Consolidado de Primas" & vbLf & "1 LQ 7700501 03/01/2024" & vbLf & "fin")
         Assert.StartsWith("RIMAC/3 D/RENOVACION/RIMAC_3D_RENOVACION#,#", e)
-        Assert.Equal("4400501|03/01/2024|03/01/2025|300.00||7700501|DOL|NO|PDF|EMPRESA CINCO SAC|RENOVACION|3 D|RIMAC|N|0|0|0|01/01/1900|||0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400501|03/01/2024|03/01/2025|300.00||7700501|DOL|NO|PDF|EMPRESA CINCO SAC|RENOVACION|3 D|RIMAC|N|0|0|0|01/01/1900|||0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(300D, Grabar("4400501", "7700501"))
     End Sub
 
@@ -110,7 +103,7 @@ Public Class LectoresGeneralesTests
             "Vigencia-Inicio: 03/01/2024 12:00 Término: 03/01/2025 12:00" & vbLf & "Ubicación de Riesgo" & vbLf & "Dirección: AV. LIMA 123" & vbLf &
             "Suma Asegurada : S/ 100000.00" & vbLf & "Prima Comercial S/ 800.00" & vbLf & "Proforma Nro.  7700601 emitida" & vbLf & "fin")
         Assert.StartsWith("POSITIVA/TODO RIESGO (CAR)/RENOVACION/POSITIVA_CAR_RENOVACION#,#", e)
-        Assert.Equal("4400601|03/01/2024|03/01/2025|800.00||7700601|SOL|NO|PDF|EMPRESA SEIS SAC|RENOVACION|TODO RIESGO (CAR)|POSITIVA|N|0|0|0|01/01/1900|100000|AV. LIMA 123|0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400601|03/01/2024|03/01/2025|800.00||7700601|SOL|NO|PDF|EMPRESA SEIS SAC|RENOVACION|TODO RIESGO (CAR)|POSITIVA|N|0|0|0|01/01/1900|100000|AV. LIMA 123|0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(800D, Grabar("4400601", "7700601"))
     End Sub
 
@@ -123,7 +116,7 @@ Public Class LectoresGeneralesTests
             "CAPITAL SOCIAL SUSCRITO Y PAGADO" & vbLf & "PRIMA COMERCIAL 900.00" & vbLf & "VIGENCIA" & vbLf & "EMPRESA SIETE SAC" & vbLf & "fin",
             "SECCION: CASCOS NO PESQUEROS" & vbLf & "COBERTURA GLOBAL" & vbLf & "1" & vbLf & "2" & vbLf & "3" & vbLf & "4" & vbLf & "5" & vbLf & "150000.00" & vbLf & "fin")
         Assert.StartsWith("PACIFICO/CASCOS/RENOVACION/PACIFICO_CASCOS_RENOVACION#,#", e)
-        Assert.Equal("4400701|03/01/2024|03/01/2025|900.00||7700701|SOL|NO|PDF|EMPRESA SIETE SAC|RENOVACION|CASCOS|PACIFICO|N|0|0|0|01/01/1900|150000.00|MATRICULAERR/BANDERAERR/AÑO FABRICACIONERR|0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400701|03/01/2024|03/01/2025|900.00||7700701|SOL|NO|PDF|EMPRESA SIETE SAC|RENOVACION|CASCOS|PACIFICO|N|0|0|0|01/01/1900|150000.00|MATRICULAERR/BANDERAERR/AÑO FABRICACIONERR|0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(900D, Grabar("4400701", "7700701"))
     End Sub
 
@@ -134,7 +127,7 @@ Public Class LectoresGeneralesTests
             "LA POSITIVA SEGUROS - DAÑO PATRIMONIAL" & vbLf & "ENDOSO DE DERECHOS" & vbLf & "PÓLIZA N°: 4400801" & vbLf & "fin")
         Assert.StartsWith("POSITIVA/DAÑOS PATRIMONIALES/ENDOSO/POSITIVA_DAÑOPATRIMONIAL_ENDOSO#,#", e)
         Assert.Equal(-1, Procedimientos.cMtz_SP)
-        Assert.Equal("4400801|4400801|ENDOSO|4400801|PDF|PDF|DAÑOS PATRIMONIALES|POSITIVA", Campos(Procedimientos.vMtz_IA(0)))
+        Assert.Equal("4400801|4400801|ENDOSO|4400801|PDF|PDF|DAÑOS PATRIMONIALES|POSITIVA", Campos(Procedimientos.vMtz_IA(0), ruta))
     End Sub
 
     <Fact>
@@ -147,7 +140,7 @@ Public Class LectoresGeneralesTests
             "NRO. CUOTA" & vbLf & "1" & vbLf & "2" & vbLf & "3" & vbLf & "4" & vbLf & "5" & vbLf & "6" & vbLf & "7700901 01 400.00 03/01/2024" & vbLf & "fin",
             "SUMA ASEGURADA" & vbLf & "Cobertura general 50000.00" & vbLf & "fin")
         Assert.StartsWith("MAPFRE/DESHONESTIDAD/RENOVACION/MAPFRE_DESHONESTIDAD_RENOVACION#,#", e)
-        Assert.Equal("4400901|03/01/2024|03/01/2025|400.00||7700901|SOL|NO|PDF|EMPRESA NUEVE SAC|RENOVACION|DESHONESTIDAD|MAPFRE|N|0|0|0|01/01/1900|50000.00|Cobertura general|0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4400901|03/01/2024|03/01/2025|400.00||7700901|SOL|NO|PDF|EMPRESA NUEVE SAC|RENOVACION|DESHONESTIDAD|MAPFRE|N|0|0|0|01/01/1900|50000.00|Cobertura general|0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(400D, Grabar("4400901", "7700901"))
     End Sub
 
@@ -157,7 +150,7 @@ Public Class LectoresGeneralesTests
         Dim e = Leer("CONVENIO_4401001.pdf", "HP Exstream Version 9.5",
             "PACIFICO SEGUROS" & vbLf & "CONVENIO DE PAGO DE PRIMAS" & vbLf & "Fecha : 03/01/2024" & vbLf & "Seguro Hogar N° 4401001, Lima" & vbLf & "fin")
         Assert.StartsWith("PACIFICO/DOMICILIARIO/CONVENIO/PACIFICO_DOMICILIARIO_CONVENIO_HPExstream#,#", e)
-        Assert.Equal("4401001|4401001|CONVENIO|4401001|PDF|PDF|DOMICILIARIO|PACIFICO", Campos(Procedimientos.vMtz_IA(0)))
+        Assert.Equal("4401001|4401001|CONVENIO|4401001|PDF|PDF|DOMICILIARIO|PACIFICO", Campos(Procedimientos.vMtz_IA(0), ruta))
     End Sub
 
     <Fact>
@@ -168,7 +161,7 @@ Public Class LectoresGeneralesTests
             "Vigencia-Inicio: 03/01/2024 12:00 Término: 03/01/2025 12:00" & vbLf & "Razón Social: EMPRESA ONCE SAC Nacionalidad: PERUANO" & vbLf &
             "Proforma Nro.  7701101 del 03/01/2024" & vbLf & "Prima Comercial US$ 120.00" & vbLf & "Existencias US$ 20000.00" & vbLf & "fin")
         Assert.StartsWith("POSITIVA/MULTIRIESGO NEGOCIOS/INCLUSION/POSITIVA_MULTI_NEG_INCLUSION_HPExstream#,#", e)
-        Assert.Equal("4401101|03/01/2024|03/01/2025|120.00||7701101|DOL|SI|PDF|EMPRESA ONCE SAC|INCLUSION|MULTIRIESGO NEGOCIOS|POSITIVA|N|0|0|0|01/01/1900|20000.00|||0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4401101|03/01/2024|03/01/2025|120.00||7701101|DOL|SI|PDF|EMPRESA ONCE SAC|INCLUSION|MULTIRIESGO NEGOCIOS|POSITIVA|N|0|0|0|01/01/1900|20000.00|||0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(120D, Grabar("4401101", "7701101"))
     End Sub
 
@@ -177,7 +170,7 @@ Public Class LectoresGeneralesTests
         Dim e = Leer("CP_4401201.pdf", Nothing,
             "RIMAC SEGUROS - RESPONSABILIDAD CIVIL" & vbLf & "CONDICIONES PARTICULARES" & vbLf & "Póliza 1201 - 4401201" & vbLf & "fin")
         Assert.StartsWith("RIMAC/RESPONSABILIDAD CIVIL/CONDICIONES PARTICULARES/RIMAC_RESPONSABILIDADCIVIL_CP#,#", e)
-        Assert.Equal("4401201|4401201|CONDICIONES PARTICULARES|4401201|PDF|PDF|RESPONSABILIDAD CIVIL|RIMAC", Campos(Procedimientos.vMtz_IA(0)))
+        Assert.Equal("4401201|4401201|CONDICIONES PARTICULARES|4401201|PDF|PDF|RESPONSABILIDAD CIVIL|RIMAC", Campos(Procedimientos.vMtz_IA(0), ruta))
     End Sub
 
     <Fact>
@@ -189,7 +182,7 @@ Public Class LectoresGeneralesTests
             "DINERO Y/O VALORES" & vbLf & "1" & vbLf & "2" & vbLf & "3" & vbLf & "25000.00" & vbLf & "fin",
             "Consolidado de Primas" & vbLf & "Prima Comercial 350.00" & vbLf & "1 7701301 LQ 350.00" & vbLf & "fin")
         Assert.StartsWith("RIMAC/ROBO/RENOVACION/RIMAC_ROBO_RENOVACION#,#", e)
-        Assert.Equal("4401301|03/01/2024|03/01/2025|350.00||7701301|SOL|NO|PDF|EMPRESA TRECE SAC|RENOVACION|ROBO|RIMAC|N|0|0|0|01/01/1900|25000.00|LOCALAV. LIMA 456LIMA|0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4401301|03/01/2024|03/01/2025|350.00||7701301|SOL|NO|PDF|EMPRESA TRECE SAC|RENOVACION|ROBO|RIMAC|N|0|0|0|01/01/1900|25000.00|LOCALAV. LIMA 456LIMA|0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(350D, Grabar("4401301", "7701301"))
     End Sub
 
@@ -201,7 +194,7 @@ Public Class LectoresGeneralesTests
             "Asegurado: EMPRESA CATORCE SAC" & vbLf & "Póliza: 4401401 Aplicación 12" & vbLf & "Fecha de Salida : 03/01/2024 Callao" & vbLf &
             "Prima Neta : 75.00" & vbLf & "Descripción MT : REPUESTOS" & vbLf & "fin")
         Assert.StartsWith("POSITIVA/TRANSPORTE IMPORTACION/INCLUSION/POSITIVA_TRANS_IMP_INCLUSION#,#", e)
-        Assert.Equal("4401401|03/01/2024|03/01/2024|75.00||7701401|DOL|SI|PDF|EMPRESA CATORCE SAC|INCLUSION|TRANSPORTE IMPORTACION|POSITIVA|N|0|0|0|01/01/1900|0|REPUESTOS||0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4401401|03/01/2024|03/01/2024|75.00||7701401|DOL|SI|PDF|EMPRESA CATORCE SAC|INCLUSION|TRANSPORTE IMPORTACION|POSITIVA|N|0|0|0|01/01/1900|0|REPUESTOS||0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(75D, Grabar("4401401", "7701401"))
     End Sub
 
@@ -213,7 +206,7 @@ Public Class LectoresGeneralesTests
             "EMPRESA QUINCE SAC" & vbLf & "Póliza  TRANSPORTE" & vbLf & "1" & vbLf & "2" & vbLf & "60.00" & vbLf & "fin",
             "CERTIFICADO N° 15" & vbLf & "TRCA - 4401501" & vbLf & "DESDE HASTA" & vbLf & "03/01/2024" & vbLf & "DESCRIPCION DE LA MERCANCIA" & vbLf & "TELAS" & vbLf & "fin")
         Assert.StartsWith("PACIFICO/TRANSPORTE NACIONAL/INCLUSION/PACIFICO_TRANS_NAC_INCLUSION#,#", e)
-        Assert.Equal("4401501|03/01/2024|03/01/2024|60.00||7701501|DOL|SI|PDF|EMPRESA QUINCE SAC|INCLUSION|TRANSPORTE NACIONAL|PACIFICO|N|0|0|0|01/01/1900|0|TELAS||0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4401501|03/01/2024|03/01/2024|60.00||7701501|DOL|SI|PDF|EMPRESA QUINCE SAC|INCLUSION|TRANSPORTE NACIONAL|PACIFICO|N|0|0|0|01/01/1900|0|TELAS||0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(60D, Grabar("4401501", "7701501"))
     End Sub
 
@@ -226,7 +219,7 @@ Public Class LectoresGeneralesTests
             "I.G.V." & vbLf & "700.00" & vbLf & "fin",
             "Consolidado de Primas" & vbLf & "1 LQ 7701601 03/01/2024" & vbLf & "fin")
         Assert.StartsWith("RIMAC/TREC/RENOVACION/RIMAC_TREC_RENOVACION#,#", e)
-        Assert.Equal("4401601|03/01/2024|03/01/2025|700.00||7701601|SOL|NO|PDF|EMPRESA DIECISEIS SAC|RENOVACION|TREC|RIMAC|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0)))
+        Assert.Equal("4401601|03/01/2024|03/01/2025|700.00||7701601|SOL|NO|PDF|EMPRESA DIECISEIS SAC|RENOVACION|TREC|RIMAC|N|0|0|0|01/01/1900|0||0|0", Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal(700D, Grabar("4401601", "7701601"))
     End Sub
 

@@ -2,11 +2,6 @@
 ''' their rules (11_reglas_sctr_eps.sql) and read by their routines.</summary>
 Public Class LectoresSctrEpsTests
 
-    ''' <summary>A matrix row with "|" between fields and "PDF" for the file's path.</summary>
-    Private Shared Function Campos(fila As String, ruta As String) As String
-        Return fila.Replace(ruta, "PDF").Replace("#,#", "|")
-    End Function
-
     ''' <summary>A PROTECTA billing notice named R_: PROTECTA_SCTR_PENSION_RENOVACION reads the settlement
     ''' after "AC-SCTR-" and the premium after "PRIMA TOTAL"; GrabarMatriz_SP records the renewal.</summary>
     <Fact>
@@ -25,9 +20,7 @@ Public Class LectoresSctrEpsTests
                      Campos(Procedimientos.vMtz_SP(0), ruta))
         Assert.Equal("7202501|0098765|LIQ|0098765|PDF|PDF|PENSION|PROTECTA", Campos(Procedimientos.vMtz_IA(0), ruta))
 
-        PELRETRA.crypto.vUSUARIO_SACS = "ADMIN"
-        PELRETRA.General.GrabarMatriz_SP()
-        Assert.EndsWith("OK", Procedimientos.vMtz_SPMail(0))
+        GrabarComoAdmin()
         Assert.Equal(2450.8D, CDec(Sql("SELECT prima FROM movimiento WHERE poliza = '7202501' AND tipo = 'RENOVACION' AND liquidacion = '0098765'")))
         Assert.Equal(New Date(2025, 3, 1), CDate(Sql("SELECT fecha_desde FROM poliza WHERE poliza = '7202501'")))
     End Sub

@@ -17,9 +17,7 @@ Public Class LectoresVidaLeyTests
 
     ''' <summary>Records the SP rows as ADMIN and returns the movement's type, settlement and premium.</summary>
     Private Function Grabar(poliza As String) As String
-        crypto.vUSUARIO_SACS = "ADMIN"
-        General.GrabarMatriz_SP()
-        Assert.EndsWith("OK", vMtz_SPMail(0))
+        GrabarComoAdmin()
         Return CStr(Sql("SELECT tipo || '/' || liquidacion || '/' || prima FROM movimiento WHERE poliza = @p0", poliza))
     End Function
 

@@ -38,7 +38,7 @@ Public Class PdfTests
 
     <Fact>
     Public Sub CrecerSctrPensionInclusionLeeElAviso()
-        ReiniciarMatrices()
+        PELRETRA.General.VaciarMatrices()
         Dim pdf = CarpetaNueva() & "crecer.pdf"
         CrearPdf(pdf, "Writer", "AVISO DE COBRANZA" & vbLf &
                  "Contrato: 7001234 Moneda: SOLES" & vbLf &
