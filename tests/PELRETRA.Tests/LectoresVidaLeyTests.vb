@@ -45,6 +45,32 @@ Public Class LectoresVidaLeyTests
         Assert.Equal("INCLUSION/F001-00012345/250.00", Grabar(poliza))
     End Sub
 
+    ''' <summary>A Vida Ley credit note holds "Cliente" as the pension one does: the pension rule must not
+    ''' take it, and a pension credit note must still reach its own reader.</summary>
+    <Fact>
+    Public Sub ProtectaNotaDeCreditoVaAlLectorDeSuRamo()
+        Dim carpeta = CarpetaNueva()
+        CrearPdf(carpeta & "E_PROTECTA.pdf", Nothing, "PROTECTA SECURITY - SEGURO VIDA LEY" & vbLf &
+                 "NOTA DE CRÉDITO ELECTRÓNICA" & vbLf & "RUC: 20517207331" & vbLf & "FC01-00004567" & vbLf &
+                 "Cliente EMPRESA DEMO SAC" & vbLf & "Vigencia Del 01/02/25 al 01/03/25" & vbLf &
+                 "7300123 : Póliza" & vbLf & "Representación impresa autorizada por SUNAT" & vbLf & "S/ 150.00 177.00" & vbLf & "Lima")
+        Dim cla = ClasificarYLeer(carpeta)
+        Assert.StartsWith("PROTECTA/VIDA LEY/EXCLUSION/PROTECTA_VIDALEY_EXCLUSION#,#", cla.Single())
+        Assert.Equal(0, cMtz_SP)
+        Assert.Equal({"7300123", "01/02/2025", "01/03/2025", "150.00", "177.00", "FC01-00004567", "SOL", "SI"}, Campos(vMtz_SP(0)).Take(8))
+        Assert.Equal({"EMPRESA DEMO SAC", "EXCLUSION", "VIDA LEY", "PROTECTA"}, Campos(vMtz_SP(0)).Skip(9).Take(4))
+
+        carpeta = CarpetaNueva()
+        CrearPdf(carpeta & "E_PROTECTA.pdf", Nothing, "PROTECTA SECURITY" & vbLf &
+                 "NOTA DE CRÉDITO ELECTRÓNICA" & vbLf & "RUC: 20517207331" & vbLf & "FC01-00004568" & vbLf &
+                 "Cliente MINERA DEL SUR SAC" & vbLf & "Vigencia Del 01/02/25 al 01/03/25" & vbLf &
+                 "SCTR - Pensiones" & vbLf & "7400123 MENSUAL" & vbLf & "Representación impresa autorizada por SUNAT" & vbLf & "S/ 80.00 94.40" & vbLf & "Lima")
+        cla = ClasificarYLeer(carpeta)
+        Assert.StartsWith("PROTECTA/PENSION/EXCLUSION/PROTECTA_SCTR_PENSION_EXCLUSION#,#", cla.Single())
+        Assert.Equal(0, cMtz_SP)
+        Assert.Equal({"7400123", "FC01-00004568"}, Campos(vMtz_SP(0)).Where(Function(c, i) i = 0 Or i = 5))
+    End Sub
+
     <Fact>
     Public Sub RimacObrerosRenovacionVaAlLectorDeObrerosYConservaSuRamo()
         Dim poliza = NuevaPoliza("RIMAC", "VIDA LEY OBREROS")
