@@ -140,9 +140,10 @@ MuestraDatos:
 
         Catch ex As Exception
             ' Any exception on any page lands here. This includes a missing label, a short line or
-            ' a too-short split. The remaining pages are skipped and nothing reaches the caller,
+            ' a too-short split. The remaining pages are skipped, the error is passed on to the caller,
             ' but rows already passed to LlenaMatriz_SP and LlenaMatriz_IA for earlier pages stay.
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -213,6 +214,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -279,6 +281,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -360,6 +363,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -408,7 +412,7 @@ MuestraDatos:
                     'VIGENCIA : 23/05/2021 A 31/05/2021
                     posini = vDataPDF.IndexOf("VIGENCIA : ") + 11
                     vFecIni = vDataPDF.Substring(posini, 10).Trim
-                    posini = posini + 11
+                    posini = posini + 13
                     vFecFin = vDataPDF.Substring(posini, 10).Trim
 
                     posini = vDataPDF.IndexOf("Pag.")
@@ -436,6 +440,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -513,6 +518,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -604,6 +610,7 @@ MuestraDatos:
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
