@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 Partial Module CiaRamoTipo
     Public Sub RIMAC_EPS_EPS_INFORME_HISTORICO(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so a missing or unreadable file raises to the
-        ' caller instead of being swallowed below.
+        ' caller.
         Dim reader As New PdfReader(vFilename)
         Dim paginas As Integer = reader.NumberOfPages
         Dim vtextoPDF As String
@@ -54,6 +54,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_EPS_EPS_FACTURA(vFilename As String, vTipodoc As String, xCia As String)
@@ -100,6 +101,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_EPS_EPS_FACTURAPRIMA(vFilename As String, vTipodoc As String, xCia As String)
@@ -142,6 +144,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_EPS_EPS_CONST_EXCLUSION(vFilename As String, vTipodoc As String, xCia As String)
@@ -182,6 +185,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -224,12 +228,13 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
     ''' <summary>
     ''' The PDF is never opened. The policy comes only from the file name and also serves as the
-    ''' settlement. Any error is ignored and no record is written.
+    ''' settlement. Any error is passed on and no record is written.
     ''' </summary>
     Public Sub RIMAC_EPS_EPS_INF_MOV_AFILIADO_NINGUNO(vFilename As String, vTipodoc As String, xCia As String)
         Dim vExtension As String = System.IO.Path.GetExtension(vFilename)
@@ -244,6 +249,7 @@ Partial Module CiaRamoTipo
 
             LlenaMatriz_IA(vPoliza, vLIQ, vTipodoc, vLIQ, vFilename, vExtension, vRamo, xCia)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -284,6 +290,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_SALUD_CONSTANCIA_PDFIUM(vFilename As String, vTipodoc As String, xCia As String)
@@ -324,6 +331,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_SALUD_CONSTANCIA_JASPER(vFilename As String, vTipodoc As String, xCia As String)
@@ -362,6 +370,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_SALUD_CONSTANCIA_JASPERMANUAL(vFilename As String, vTipodoc As String, xCia As String)
@@ -398,6 +407,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_PENSION_CONSTANCIA_PDFIUM(vFilename As String, vTipodoc As String, xCia As String)
@@ -434,6 +444,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_PENSION_CONSTANCIA_JASPER(vFilename As String, vTipodoc As String, xCia As String)
@@ -470,6 +481,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_SCTR_PENSION_CONSTANCIA_JASPERMANUAL(vFilename As String, vTipodoc As String, xCia As String)
@@ -505,6 +517,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -648,6 +661,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
