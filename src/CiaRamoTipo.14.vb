@@ -70,7 +70,7 @@ Partial Module CiaRamoTipo
                         ' the number ends there and a reason follows on the same line (ik2 becomes
                         ' False). Otherwise the number runs to the line feed. For example, "N°
                         ' 123456 MOTIVO" gives vLIQ "123456".
-                        For ik = posini To posfin
+                        For ik = posini + 1 To posfin
                             If strText.Substring(ik, 1) = " " Then
                                 posfin = ik
                                 ik2 = False
@@ -204,6 +204,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -261,7 +262,7 @@ Partial Module CiaRamoTipo
                         posini = strText.IndexOf("LIQUIDACION DE PRIMA N°") + 23
                         posfin = strText.IndexOf(vbLf, posini)
 
-                        For ik = posini To posfin
+                        For ik = posini + 1 To posfin
                             If strText.Substring(ik, 1) = " " Then
                                 posfin = ik
                                 ik2 = False
@@ -365,6 +366,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -424,6 +426,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -481,6 +484,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -528,6 +532,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -624,6 +629,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
