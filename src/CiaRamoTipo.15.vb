@@ -81,6 +81,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -159,6 +160,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
 
@@ -237,6 +239,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -301,6 +304,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
 
@@ -460,6 +464,7 @@ Partial Module CiaRamoTipo
             End If
         Catch ex As Exception
             pdfReader.Close()
+            Throw
 
         End Try
     End Sub
