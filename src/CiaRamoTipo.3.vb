@@ -70,7 +70,7 @@ Partial Module CiaRamoTipo
                     ' N° ".
                     If Not IsNumeric(vPoliza) Then
                         currentText2 = fDevuelveLinea(currentText, "LIQUIDACION  DE", 0, 6).Trim
-                        vPoliza = Left(currentText2, currentText2.IndexOf(" "))
+                        vPoliza = Left(currentText2, If(currentText2.IndexOf(" ") > -1, currentText2.IndexOf(" "), currentText2.Length))
                     End If
 
                     If Not IsNumeric(vPoliza) Then
@@ -147,6 +147,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -227,6 +228,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -339,6 +341,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -391,6 +394,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -470,7 +474,7 @@ Partial Module CiaRamoTipo
                     vLIQ = KUTICHIY(0, posfin, currentText, "LIQUIDACION  DE  PRIMA      Nº ", " ")
                     If vLIQ = "ERR" Then
                         vLIQ = fDevuelveLinea(currentText, "POLIZA", 0, 2).Trim
-                        vLIQ = Left(vLIQ, vLIQ.IndexOf(" "))
+                        If vLIQ.IndexOf(" ") > -1 Then vLIQ = Left(vLIQ, vLIQ.IndexOf(" "))
                     End If
 
 
@@ -502,6 +506,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
