@@ -84,9 +84,10 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             ' Any failure on a page, such as a marker not found or a Substring out of range, lands
-            ' here. Pages already queued stay queued, later pages are skipped, and nothing is
-            ' rethrown. The reader is closed on both paths.
+            ' here. Pages already queued stay queued, later pages are skipped, and the exception
+            ' is rethrown to the caller. The reader is closed on both paths.
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -140,6 +141,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -186,6 +188,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -231,6 +234,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -277,6 +281,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -322,6 +327,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -380,6 +386,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -428,6 +435,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 #End Region
