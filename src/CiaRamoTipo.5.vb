@@ -112,6 +112,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
 
@@ -196,6 +197,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
 
@@ -279,6 +281,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
 
@@ -360,6 +363,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
 
@@ -438,6 +442,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
 
@@ -534,6 +539,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
     End Sub
@@ -618,6 +624,7 @@ Partial Module CiaRamoTipo
 
 
                     PACIFICO_EPS_EPS_RENOVACION(vFilename, vTipodoc, xCia)
+                    Exit For
 
 
                 End If
@@ -629,6 +636,7 @@ Partial Module CiaRamoTipo
         Catch ex As Exception
 
             lector.Close()
+            Throw
 
         End Try
     End Sub
