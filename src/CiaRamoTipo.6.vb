@@ -93,6 +93,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -167,6 +168,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -219,6 +221,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -256,6 +259,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -292,6 +296,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -346,6 +351,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -391,6 +397,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -429,6 +436,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -470,6 +478,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -499,12 +508,13 @@ Partial Module CiaRamoTipo
                 InicializaVariables()
                 ' Only page 1 is read. A constancia that appears only on page 2 adds nothing.
                 If i > 1 Then Exit For
-                ' The match uses "CONSTANCIA N" without the sign, but the extraction below looks
-                ' for "Nº". If the page has "N°" instead, IndexOf gives -1 and reading starts at
-                ' offset 13.
+                ' The match uses "CONSTANCIA N" without the sign, and the extraction below looks
+                ' for "Nº" first and then for "N°".
                 If Strings.IndexOf("CONSTANCIA N") > -1 Then
 
-                    posini = Strings.IndexOf("CONSTANCIA Nº") + 14
+                    posini = Strings.IndexOf("CONSTANCIA Nº")
+                    If posini = -1 Then posini = Strings.IndexOf("CONSTANCIA N°")
+                    posini += 14
                     posfin = Strings.IndexOf(vbLf, posini)
                     vLIQ = Strings.Substring(posini, posfin - posini).Trim
 
@@ -530,6 +540,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -579,6 +590,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -624,6 +636,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 #End Region
