@@ -65,6 +65,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -114,6 +115,7 @@ Partial Module CiaRamoTipo
             Lecturas.Close()
         Catch ex As Exception
             Lecturas.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -243,7 +245,7 @@ Partial Module CiaRamoTipo
                     vMoneda = IIf(cResul.IndexOf("SOLES") > -1, "SOL", "DOL")
                     vCliente = fDevuelveLinea(cResul, "Cliente", 0, 6)
                     cadena_MOTIVOS = fDevuelveLinea(cResul, "FACTURA ", 0, 3)
-                    vPoliza = cadena_MOTIVOS.Substring(0, cResul.IndexOf(" ") - 1).Trim
+                    vPoliza = cadena_MOTIVOS.Substring(0, cadena_MOTIVOS.IndexOf(" ")).Trim
 
                     vLIQ = fDevuelveLinea(cResul, "Giro A", 0, 1).Trim
                     vPrima = fDevuelveLinea(cResul, "V. Venta", 0, 5).Trim
@@ -266,6 +268,7 @@ Partial Module CiaRamoTipo
             Lecturas.Close()
         Catch ex As Exception
             Lecturas.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -384,6 +387,7 @@ Partial Module CiaRamoTipo
             Lecturas.Close()
         Catch ex As Exception
             Lecturas.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -455,6 +459,7 @@ Partial Module CiaRamoTipo
             Lecturas.Close()
         Catch ex As Exception
             Lecturas.Close()
+            Throw
         End Try
     End Sub
 #End Region
@@ -535,6 +540,7 @@ Partial Module CiaRamoTipo
             Lecturas.Close()
         Catch ex As Exception
             Lecturas.Close()
+            Throw
         End Try
     End Sub
 #End Region
