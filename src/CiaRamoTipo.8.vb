@@ -111,6 +111,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -186,6 +187,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -256,6 +258,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -386,6 +389,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -508,6 +512,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -582,12 +587,13 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
 
     ''' <summary>
-    ''' Records only the policy and a month-year label. Any failure is swallowed, and no row is
+    ''' Records only the policy and a month-year label. Any failure is passed on, and no row is
     ''' produced.
     ''' </summary>
     Public Sub POSITIVA_SCTR_PENSION_POLIZA(vFilename As String, vTipodoc As String, xCia As String)
@@ -619,6 +625,7 @@ Partial Module CiaRamoTipo
             LlenaMatriz_IA(vPoliza, vLIQ, vTipodoc, vLIQ, vFilename, "PDF", vRamo, xCia)
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -663,7 +670,7 @@ Partial Module CiaRamoTipo
                     ' Póliza N° : 20009745 Contrato N° : ( 10491303 )
                     If vRamo = "PENSION" Then
                         ' "Póliza" is 6 characters; the offset of 7 also skips the following
-                        ' character. The policy is the rest of that line.
+                        ' character. The policy is the value after the colon, before any contract label.
                         posini = vContenidoPDF.IndexOf("Póliza") + 7
                     Else 'SALUD
                         posini = vContenidoPDF.IndexOf("Contrato") + 9
@@ -671,6 +678,8 @@ Partial Module CiaRamoTipo
 
                     posfin = vContenidoPDF.IndexOf(vbLf, posini)
                     vPoliza = vContenidoPDF.Substring(posini, posfin - posini).Trim
+                    If vPoliza.IndexOf(":") > -1 Then vPoliza = vPoliza.Substring(vPoliza.IndexOf(":") + 1).Trim
+                    If vPoliza.IndexOf("Contrato") > -1 Then vPoliza = vPoliza.Substring(0, vPoliza.IndexOf("Contrato")).Trim
 
 
                     ' Vigencia Desde : 22/09/2017 Hasta : 30/09/2017
@@ -693,6 +702,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
