@@ -55,6 +55,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -104,6 +105,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -194,6 +196,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -274,6 +277,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -335,6 +339,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -377,6 +382,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -424,6 +430,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -457,6 +464,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -543,6 +551,7 @@ Partial Module CiaRamoTipo
             oReader.Close()
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
     End Sub
 End Module
