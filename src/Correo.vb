@@ -70,10 +70,11 @@ Module Correo
                 Next
             End If
             envios.Send(automail)
-            automail.Dispose()
             auditar.InsertarAuditoria(emisor, destinatario, cc, asunto, mensaje)
         Catch ex As Exception
             MsgBox(ex.Message, , "Mensajeria Milavan: ")
+        Finally
+            automail.Dispose()
         End Try
     End Sub
 
@@ -130,6 +131,8 @@ Module Correo
             envios.Send(automail)
         Catch ex As Exception
             MsgBox(ex.Message, , "Mensajeria Milavan: ")
+        Finally
+            automail.Dispose()
         End Try
     End Sub
 
