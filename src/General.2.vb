@@ -108,16 +108,17 @@ Partial Module General
 
             Select Case vExt.ToUpper
                 Case ".PDF"
+                    APP = ""
                     TIPODOC = ExtraeTXT_PDF(strFile, APP)
                     ' With an underscore, the identifier is everything up to and including the
                     ' first one. "AP_1234" gives "AP_", while "POLIZA_9" gives "POLIZA_" and falls
-                    ' to the general classifier. Without an underscore, the name needs at least
-                    ' two characters for Substring.
+                    ' to the general classifier. Without an underscore, it is the first two
+                    ' characters, or the whole name when it is shorter.
                     If vNomfile.IndexOf("_") > -1 Then
                         vPosicion = vNomfile.IndexOf("_") + 1
                         vIdentificador = vNomfile.Substring(0, vPosicion)
                     Else
-                        vIdentificador = vNomfile.Substring(0, 2).ToUpper
+                        vIdentificador = vNomfile.Substring(0, Math.Min(2, vNomfile.Length)).ToUpper
                     End If
 
 
@@ -154,7 +155,7 @@ Partial Module General
                         ' is kept whatever the name.
                         Select Case Arr(2)
                             Case "RENOVACION"
-                                If vNomfile.Substring(0, 2).ToUpper = "R_" Then
+                                If vNomfile.ToUpper.StartsWith("R_") Then
                                     ContadorCLA += 1
                                     ' Each entry is the classification, creator and full path
                                     ' joined by "#,#", the same separator the report later splits
@@ -162,22 +163,22 @@ Partial Module General
                                     MatrizCLA(ContadorCLA) = vClasifica & "#,#" & APP & "#,#" & strFile
                                 End If
                             Case "INCLUSION"
-                                If vNomfile.Substring(0, 2).ToUpper = "I_" Then
+                                If vNomfile.ToUpper.StartsWith("I_") Then
                                     ContadorCLA += 1
                                     MatrizCLA(ContadorCLA) = vClasifica & "#,#" & APP & "#,#" & strFile
                                 End If
                             Case "EXCLUSION"
-                                If vNomfile.Substring(0, 2).ToUpper = "E_" Then
+                                If vNomfile.ToUpper.StartsWith("E_") Then
                                     ContadorCLA += 1
                                     MatrizCLA(ContadorCLA) = vClasifica & "#,#" & APP & "#,#" & strFile
                                 End If
                             Case "AJUSTE POSITIVO"
-                                If vNomfile.Substring(0, 3).ToUpper = "AP_" Then
+                                If vNomfile.ToUpper.StartsWith("AP_") Then
                                     ContadorCLA += 1
                                     MatrizCLA(ContadorCLA) = vClasifica & "#,#" & APP & "#,#" & strFile
                                 End If
                             Case "AJUSTE NEGATIVO"
-                                If vNomfile.Substring(0, 3).ToUpper = "AN_" Then
+                                If vNomfile.ToUpper.StartsWith("AN_") Then
                                     ContadorCLA += 1
                                     MatrizCLA(ContadorCLA) = vClasifica & "#,#" & APP & "#,#" & strFile
                                 End If
@@ -410,6 +411,7 @@ Partial Module General
                 Result += ControlChars.NewLine & "**********************    FIN PAG." & page.ToString & "    ****************************" & ControlChars.NewLine
             Next
 
+            pdfReader.Close()
             Return Result
 
         Catch excError As System.Exception
@@ -420,9 +422,10 @@ Partial Module General
     End Function
 
     Public Function ExtraeTXT_PDF(filename As String, ByRef APP As String) As String
+        Dim pdfReader As PdfReader = Nothing
 
         Try
-            Dim pdfReader As New PdfReader(filename)
+            pdfReader = New PdfReader(filename)
             Dim numberOfPages As Integer = pdfReader.NumberOfPages 'Total Number of pages in PDF
             Dim Result As String = ""
             Dim metaData As New Dictionary(Of String, String)()
@@ -456,6 +459,7 @@ Partial Module General
 
         Catch excError As System.Exception
             ' On failure this returns "" after a message box showing the exception source.
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             ExtraeTXT_PDF = ""
             MsgBox(excError.Source, MsgBoxStyle.Critical, "PELRETRA")
         End Try
