@@ -176,7 +176,7 @@ Partial Module General
 
         nNombreArchivo = Path.GetFileNameWithoutExtension(vFilename).ToUpper
         ' "P_12345_X.pdf" gives "12345". Any other name falls back to vValor.
-        If nNombreArchivo.Substring(0, 2).ToUpper = "P_" Then
+        If nNombreArchivo.StartsWith("P_", StringComparison.Ordinal) Then
             Dim nValor() As String = Regex.Split(nNombreArchivo, "_")
             If nValor.Length >= 2 Then
                 xPoliza = nValor(1)
