@@ -40,6 +40,7 @@ Module RG_3D
     ''' </summary>
     Sub InicializaVariables()
         vPoliza = ""
+        vCliente = ""
         vRamo = ""
         vMoneda = ""
         vTieneEmision = ""
@@ -64,7 +65,7 @@ Module RG_3D
     Sub RIMAC_3D_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
 
         ' The reader is opened outside the Try, so an unreadable or missing file raises to the
-        ' caller instead of being swallowed.
+        ' caller.
         Dim readerPDF As PdfReader = New PdfReader(vFilename)
         Dim intNumeroPaginas As Integer = readerPDF.NumberOfPages
         Dim strPage As String
@@ -118,9 +119,10 @@ Module RG_3D
             Next
             readerPDF.Close()
         Catch ex As Exception
-            ' Errors are swallowed after closing the reader, so the caller sees no failure, only
+            ' Errors are passed on to the caller after closing the reader; rows already added stay, only
             ' missing rows.
             readerPDF.Close()
+            Throw
         End Try
     End Sub
     Sub POSITIVA_3D_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -176,6 +178,7 @@ Module RG_3D
             readerPDF.Close()
         Catch ex As Exception
             readerPDF.Close()
+            Throw
         End Try
     End Sub
     Sub POSITIVA_3D_ENDOSO(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -210,6 +213,7 @@ Module RG_3D
             readerPDF.Close()
         Catch ex As Exception
             readerPDF.Close()
+            Throw
         End Try
     End Sub
 End Module
