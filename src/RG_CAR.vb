@@ -25,7 +25,7 @@ Module RG_CAR
     ''' number.
     ''' </summary>
     Public Sub InicializaVariables()
-        vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = ""
+        vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vCliente = ""
         vLIQ = "" : vPrima = "" : vPrimaTOTAL = "" : vSumaasegurada = "0" : vInteres = ""
         vFecIni = "" : vFecFin = ""
         posini = 1 : posfin = 1 : vFecFinXX = "" : vCaracter = "" : VObs = ""
@@ -39,7 +39,7 @@ Module RG_CAR
     ''' </summary>
     Public Sub CHUBB_CAR_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is created before the Try, so a missing or unreadable file raises to the
-        ' caller. Later failures end in the Catch, which only closes the reader.
+        ' caller. Later failures end in the Catch, which closes the reader and raises them again.
         Dim pdfReader As New iTextSharp.text.pdf.PdfReader(vFilename)
         Dim uPag As Integer = pdfReader.NumberOfPages
         Dim lineaBC As String
@@ -115,6 +115,7 @@ Module RG_CAR
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -180,6 +181,7 @@ Module RG_CAR
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -250,6 +252,7 @@ Module RG_CAR
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -311,6 +314,7 @@ Module RG_CAR
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -390,6 +394,7 @@ Module RG_CAR
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
