@@ -22,7 +22,7 @@ Module RG_CASCOS
     ''' Same reset as in RG_CAR. It also empties VObs, which the reader below appends to.
     ''' </summary>
     Public Sub InicializaVariables()
-        vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = ""
+        vPoliza = "" : vCliente = "" : vRamo = "" : vMoneda = "" : vTieneEmision = ""
         vLIQ = "" : vPrima = "" : vPrimaTOTAL = "" : vSumaasegurada = "0" : vInteres = ""
         vFecIni = "" : vFecFin = ""
         posini = 1 : posfin = 1 : vFecFinXX = "" : vCaracter = "" : VObs = ""
@@ -102,6 +102,7 @@ Module RG_CASCOS
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
