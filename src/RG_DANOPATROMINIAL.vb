@@ -50,7 +50,7 @@ Module RG_DANOPATROMINIAL
 
     Public Sub PACIFICO_DAÑOPATRIMONIAL_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so a file that cannot be opened raises to the
-        ' caller instead of being swallowed.
+        ' caller.
         Dim miPDF As New iTextSharp.text.pdf.PdfReader(vFilename)
         Dim cantHojas As Integer = miPDF.NumberOfPages
         Dim clsStrategy As iTextSharp.text.pdf.parser.ITextExtractionStrategy
@@ -124,7 +124,7 @@ Module RG_DANOPATROMINIAL
                     Else
                         For i = 1 To cuantas
                             Vfechavencimientoprimeraletra = fDevuelveLinea(LineaTexto, "ILLARY", 0, i)
-                            Vncupon = Left(fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas + i), 1)
+                            Vncupon = Regex.Match(fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas + i).Trim, "^\d+").Value
                             vLIQ = fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas * 2 + i)
                             vPrima = fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas * 3 + i)
                             LlenaLiquidaciones(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", Vncupon, "0", Vfechavencimientoprimeraletra, vSumaasegurada.Trim, VObs, "0", "0")
@@ -190,6 +190,7 @@ Module RG_DANOPATROMINIAL
             End If
         Catch ex As Exception
             miPDF.Close()
+            Throw
         End Try
     End Sub
 
@@ -244,7 +245,7 @@ Module RG_DANOPATROMINIAL
                 ' supplies it as the first token of the line after its heading.
                 If vPrima = "ERR" And LineaTexto.IndexOf("CONSOLIDADO DE PRIMAS") > -1 And LineaTexto.IndexOf("FACTURACION:") > -1 Then
                     vStringFinal = fDevuelveLinea(LineaTexto, "CONSOLIDADO DE", 0, 1).Trim()
-                    vPrima = Left(vStringFinal, vStringFinal.IndexOf(" "))
+                    vPrima = vStringFinal.Split(" "c)(0)
 
                     LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", "0", "0", "01/01/1900", vSumaasegurada.Trim, VObs, "0", "0")
                     LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, extension, vRamo, xCia)
@@ -271,6 +272,7 @@ Module RG_DANOPATROMINIAL
 
         Catch ex As Exception
             miPDF.Close()
+            Throw
         End Try
     End Sub
 
@@ -311,6 +313,7 @@ Module RG_DANOPATROMINIAL
 
         Catch ex As Exception
             miPDF.Close()
+            Throw
         End Try
     End Sub
 
