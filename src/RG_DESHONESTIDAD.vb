@@ -48,6 +48,7 @@ Module RG_DESHONESTIDAD
     Sub InicializaVariables()
         vPoliza = ""
         vRamo = ""
+        vCliente = ""
         vMoneda = ""
         vTieneEmision = ""
         vLIQ = ""
@@ -136,6 +137,7 @@ Module RG_DESHONESTIDAD
             vPages.Close()
         Catch ex As Exception
             vPages.Close()
+            Throw
         End Try
     End Sub
     Sub POSITIVA_DESHONESTIDAD_RENOVACION_HPExstream(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -201,6 +203,7 @@ Module RG_DESHONESTIDAD
             vPages.Close()
         Catch ex As Exception
             vPages.Close()
+            Throw
         End Try
     End Sub
     Sub RIMAC_DESHONESTIDAD_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -279,6 +282,7 @@ Module RG_DESHONESTIDAD
             vPages.Close()
         Catch ex As Exception
             vPages.Close()
+            Throw
         End Try
     End Sub
 
