@@ -19,6 +19,7 @@ Module RG_DOMICILIARIO
     Dim vFecFinXX As String = ""
     Sub InicializaVariables()
         vPoliza = ""
+        vCliente = ""
         vRamo = ""
         vMoneda = ""
         vTieneEmision = ""
@@ -119,9 +120,10 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             Next
             reader.Close()
         Catch ex As Exception
-            ' Any exception ends processing of the file without being rethrown. The reader is
+            ' Any exception ends processing of the file and is rethrown. The reader is
             ' closed, and nothing after the failing step is recorded.
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -194,6 +196,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -236,6 +239,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -306,6 +310,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
                     If vSumaasegurada = "ERR" Then
                         vSumaasegurada = KUTICHIY(0, posfin, text, "Suma Asegurada US$", vbLf).Trim
                     End If
+                    If vSumaasegurada = "ERR" Then vSumaasegurada = 0
 
                     LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "SI",
 vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimporteprimeraletra, Vfechavencimientoprimeraletra,
@@ -317,6 +322,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -487,6 +493,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -522,6 +529,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -560,6 +568,7 @@ vFilename, vCliente, vTipodoc, vRamo, xCia, VFinanciado, Vinicial, Vncupon, Vimp
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
