@@ -48,6 +48,7 @@ Module RG_MULTIRIESGO_NEG
     ''' </summary>
     Public Sub InicializaVariables()
         vPoliza = ""
+        vCliente = ""
         vRamo = ""
         vMoneda = ""
         vTieneEmision = ""
@@ -181,9 +182,10 @@ Module RG_MULTIRIESGO_NEG
             readerpaci.Close()
 
         Catch ex As Exception
-            ' The reader is closed on failure too. The exception is swallowed, so a failing file
+            ' The reader is closed on failure too. The exception is passed on, and a failing file
             ' just produces no record, or keeps one already written.
             readerpaci.Close()
+            Throw
         End Try
 
     End Sub
@@ -265,7 +267,7 @@ Module RG_MULTIRIESGO_NEG
                     ' with a space, so VObs starts with one.
                     For ii As Integer = 1 To 2
 
-                        vCaracter = fDevuelveLinea(currentPage, "Características del Riesgo", 0, ii)
+                        vCaracter = fDevuelveLinea(currentPage, IIf(currentPage.IndexOf("Características del Riesgo") > -1, "Características del Riesgo", "Caracteristicas del Riesgo"), 0, ii)
 
                         If vCaracter.IndexOf("US$") > -1 Then
                             Exit For
@@ -290,6 +292,7 @@ Module RG_MULTIRIESGO_NEG
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -339,7 +342,7 @@ Module RG_MULTIRIESGO_NEG
                     vLIQ = General.KUTICHIY(0, posfin, currentPage, "Proforma Nro.  ", " ")
 
                     If vLIQ = "ERR" Then
-                        vLIQ = General.KUTICHIY(0, posfin, currentPage, "ENDOSO DE RENOVACIÓN Nº ", Chr(10))
+                        vLIQ = General.KUTICHIY(0, posfin, currentPage, "ENDOSO DE MODIFICACIÓN Nº ", Chr(10))
                     End If
 
                     vPrima = General.KUTICHIY(0, posfin, currentPage, "Prima Comercial US$ ", Chr(10))
@@ -367,6 +370,7 @@ Module RG_MULTIRIESGO_NEG
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
     End Sub
