@@ -53,6 +53,7 @@ Module RG_RESPONSABILIDADCIVIL
         vPoliza = ""
         vRamo = ""
         vMoneda = ""
+        vCliente = ""
         vTieneEmision = ""
         vLIQ = ""
         vPrima = ""
@@ -85,8 +86,8 @@ Module RG_RESPONSABILIDADCIVIL
 
 
         ' The reader is opened outside the Try, so a file that cannot be opened throws to the
-        ' caller. Any error inside the Try is swallowed after closing the reader, and nothing
-        ' further is registered.
+        ' caller. Any error inside the Try closes the reader and is then rethrown to the caller,
+        ' and nothing further is registered.
         Dim pdfReader As PdfReader = New PdfReader(vFilename)
         Dim numberOfPages As Int32 = pdfReader.NumberOfPages
         Dim currentPageText As String
@@ -128,7 +129,7 @@ Module RG_RESPONSABILIDADCIVIL
                     lineaX = KUTICHIY(posini, posfin, currentPageText, "Renovacion ", " ")
                     ' This is the installment count read after "Renovacion ". If the text is not
                     ' numeric it stays 0, and the installment block never runs.
-                    score2 = IIf(IsNumeric(lineaX), CInt(lineaX), 0)
+                    score2 = If(IsNumeric(lineaX), CInt(lineaX), 0)
                 End If
                 ' score2 is above zero only after a "CONDICIONES PARTICULARES" page has been read.
                 ' That can be an earlier page or this same page, because that check runs first.
@@ -140,7 +141,7 @@ Module RG_RESPONSABILIDADCIVIL
                         py1 = System.Text.RegularExpressions.Regex.Split(lineaX, " ")
                         ' Fields are split on single spaces: token 0 is the liquidation, token 2
                         ' the premium and token 4 the due date. A row with fewer than five tokens
-                        ' throws. The Catch then only closes the reader, so later rows and the
+                        ' throws. The Catch then closes the reader and rethrows, so later rows and the
                         ' summary calls are skipped, but rows already sent to LlenaLiquidaciones
                         ' stay sent.
                         Vfechavencimientoprimeraletra = py1(4)
@@ -159,6 +160,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PACIFICO_RESPONSABILIDADCIVIL_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -228,6 +230,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -302,6 +305,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -389,6 +393,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_RESPONSABILIDADCIVIL_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -525,6 +530,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -568,6 +574,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -608,6 +615,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -646,6 +654,7 @@ Module RG_RESPONSABILIDADCIVIL
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 End Module
