@@ -13,7 +13,7 @@ Module RG_ROBO
     ''' defaults.
     ''' </summary>
     Public Sub InicializaVariables()
-		vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
+		vPoliza = "" : vCliente = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
 		vSumaasegurada = "0" : vInteres = "" : vFecIni = "" : vFecFin = ""
         posini = 1 : posfin = 1 : vFecFinXX = "" : vCaracter = "" : VObs = ""
         ' These defaults mean not financed. They match the literals the second reader passes
@@ -71,8 +71,9 @@ Module RG_ROBO
             Next
             lector.Close()
         Catch ex As Exception
-            ' Any extraction error ends this file silently. Anything already recorded stays.
+            ' Any extraction error ends this file and is passed to the caller. Anything already recorded stays.
             lector.Close()
+            Throw
         End Try
 
     End Sub
@@ -135,6 +136,7 @@ Module RG_ROBO
             lector.Close()
 		Catch ex As Exception
 			lector.Close()
+			Throw
 		End Try
 
     End Sub
