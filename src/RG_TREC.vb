@@ -46,6 +46,7 @@ Module RG_TREC
     ''' </summary>
     Public Sub InicializaVariables()
         vPoliza = "" ' 0 1POLIZA'' Numero de Poliza 
+        vCliente = ""
         vRamo = "" ' 2 RAMO 
         vMoneda = "" '3MONEDA
         vTieneEmision = "" '6 TIENE EMISION (si il NO)
@@ -125,8 +126,8 @@ Module RG_TREC
 
                     For i = 1 To ncuotas
                         Vfechavencimientoprimeraletra = fDevuelveLinea(ss, "ILLARY", 0, i)
-                        ' Only the first character of the coupon line is kept.
-                        Vncupon = Left(fDevuelveLinea(ss, "ILLARY", 0, ncuotas + i), 1)
+                        ' Only the leading digits of the coupon line are kept.
+                        Vncupon = Regex.Match(fDevuelveLinea(ss, "ILLARY", 0, ncuotas + i), "^\s*\d+").Value.Trim
                         vLIQ = fDevuelveLinea(ss, "ILLARY", 0, ncuotas * 2 + i)
                         vPrima = fDevuelveLinea(ss, "ILLARY", 0, ncuotas * 3 + i)
 
@@ -177,12 +178,13 @@ Module RG_TREC
             Next
 
 FINDEPACIFICO_TREC_RENOVACION:
-            ' Closed on both paths. An exception ends the read silently, and records already
+            ' Closed on both paths. An exception ends the read and is passed on, and records already
             ' passed on earlier are kept.
             reader.Close()
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -249,6 +251,7 @@ FINDEMAPFRE_TREC_RENOVACION:
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -308,6 +311,7 @@ FINDERIMAC_TREC_RENOVACION:
 
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
