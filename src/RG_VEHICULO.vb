@@ -31,6 +31,7 @@ Module RG_VEHICULO
     Dim vCaracter$ = ""
     Sub InicializaVariables()
         vPoliza = ""
+        vCliente = ""
         vRamo = ""
         vMoneda = ""
         vTieneEmision = ""
@@ -47,7 +48,7 @@ Module RG_VEHICULO
     Public Sub MAPFRE_VEHICULO_RENOVACION(vFilename$, vTipodoc$, xCia$)
         Dim pdfFilename As String = vFilename, pdfText As String, pdfReader As PdfReader
         ' The reader is opened outside the Try, so a missing or unreadable file throws to the
-        ' caller. Errors after this point are swallowed by the Catch.
+        ' caller. Errors after this point are passed on by the Catch.
         pdfReader = New PdfReader(pdfFilename)
         Dim NumPaginas As Integer = pdfReader.NumberOfPages
         vVariasPaginas = IIf(pdfReader.NumberOfPages > 1, "SI", "NO")
@@ -133,6 +134,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -170,6 +172,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -288,6 +291,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -393,6 +397,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PACIFICO_VEHICULO_INCLUSION_HPExstream(vFilename$, vTipodoc$, xCia$)
@@ -451,6 +456,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PACIFICO_VEHICULO_EXCLUSION_HPExstream(vFilename$, vTipodoc$, xCia$)
@@ -508,6 +514,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -553,6 +560,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub POSITIVA_VEHICULO_RENOVACION_HPExstream(vFilename$, vTipodoc$, xCia$)
@@ -650,6 +658,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_VEHICULO_RENOVACION_OpenText_Exstream(vFilename$, vTipodoc$, xCia$)
@@ -723,7 +732,7 @@ Module RG_VEHICULO
                     End If
 
                 End If
-                If vImporteCuota = "SI" And vYaTengoValor(1) = 0 Then
+                If vImporteCuota = "SI" And vYaTengoValor(1) = 0 And s.ToUpper.IndexOf("GENERADOS") > -1 Then
                     vFechasCuotas = fDevuelveLinea(s.ToUpper, "GENERADOS", 0, 4)
                     Cadena = Regex.Split(vFechasCuotas, " ")
                     vLIQ = Cadena(2)
@@ -783,6 +792,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_VEHICULO_RENOVACION_OpenText_PDFium(vFilename$, vTipodoc$, xCia$)
@@ -907,6 +917,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_VEHICULO_RENOVACION_PRICE_OpenText_Exstream(vFilename$, vTipodoc$, xCia$)
@@ -984,6 +995,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_VEHICULO_INCLUSION_OpenText_Exstream(vFilename$, vTipodoc$, xCia$)
@@ -1064,6 +1076,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub RIMAC_VEHICULO_EXCLUSION_OpenText_Exstream(vFilename$, vTipodoc$, xCia$)
@@ -1138,6 +1151,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Public Sub QUALITAS_VEHICULO_RENOVACION(vFilename$, vTipodoc$, xCia$)
@@ -1216,6 +1230,7 @@ Module RG_VEHICULO
                     vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
                     LlenaMatriz_SP_de_Liquidacion(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda,
                               "NO", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", "0", "0", "01/01/1900", vSumaasegurada.Trim, VObs, "0", vLineaCupon)
+                    LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExtension, vRamo, xCia)
                     Exit For
                 End If
 
@@ -1224,6 +1239,7 @@ Module RG_VEHICULO
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 End Module
