@@ -50,10 +50,10 @@ Module RH_VIDAENGRUPO
         Dim CantidadPaginas As Integer
         Try
             CantidadPaginas = numpags
+            InicializaVariables()
             For nPageNumber = 1 To CantidadPaginas
                 Dim strategy As iTextSharp.text.pdf.parser.ITextExtractionStrategy = New iTextSharp.text.pdf.parser.SimpleTextExtractionStrategy()
                 sText = iTextSharp.text.pdf.parser.PdfTextExtractor.GetTextFromPage(pdfreader_liqrenovatemp, nPageNumber, strategy)
-                InicializaVariables()
 
                 ' Only pages containing "LiquidacionNro." are parsed. Each such page sends its own
                 ' row to LlenaMatriz_SP.
@@ -96,15 +96,15 @@ Module RH_VIDAENGRUPO
                                                   "N", "0", "0", "0", "01/01/1900", "0", "", "0", "0")
                 End If
             Next
-            ' This runs once after the loop, so it records the values left by the last page. If
-            ' the last page lacked "LiquidacionNro.", it receives the empty strings set by
-            ' InicializaVariables.
+            ' This runs once after the loop, so it records the values of the last page that
+            ' carried "LiquidacionNro.".
             Call Procedimientos.LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, pextension, vRamo, xCia)
             pdfreader_liqrenovatemp.Close()
         Catch ex As Exception
-            ' Any failure closes the reader and ends processing quietly. Rows already sent for
+            ' Any failure closes the reader and is passed on to the caller. Rows already sent for
             ' earlier pages stay sent, and LlenaMatriz_IA is skipped.
             pdfreader_liqrenovatemp.Close()
+            Throw
         End Try
     End Sub
 
@@ -171,6 +171,7 @@ Module RH_VIDAENGRUPO
             pdfreader_liqrenovatemp.Close()
         Catch ex As Exception
             pdfreader_liqrenovatemp.Close()
+            Throw
         End Try
     End Sub
 
@@ -214,6 +215,7 @@ Module RH_VIDAENGRUPO
             pdfreader_liqremp.Close()
         Catch ex As Exception
             pdfreader_liqremp.Close()
+            Throw
         End Try
     End Sub
 
@@ -263,6 +265,7 @@ Module RH_VIDAENGRUPO
             pdfreader_liqremp.Close()
         Catch ex As Exception
             pdfreader_liqremp.Close()
+            Throw
         End Try
     End Sub
 
