@@ -114,11 +114,12 @@ Partial Module RH_VIDALEY
                     LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExt, vRamo, xCia)
                 End If
             Next
-            ' Close is called on both paths. An exception on any page ends the whole file, and the
-            ' rows already added for earlier pages are kept.
+            ' Close is called on both paths. An exception on any page ends the whole file and is
+            ' passed on to the caller; the rows already added for earlier pages are kept.
             doc2.Close()
         Catch ex As Exception
             doc2.Close()
+            Throw
         End Try
     End Sub
     Sub PACIFICO_VIDALEY_RENOVACION_PDFCREATOR(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -166,6 +167,7 @@ Partial Module RH_VIDALEY
             doc2.Close()
         Catch ex As Exception
             doc2.Close()
+            Throw
         End Try
     End Sub
     Sub PACIFICO_VIDALEY_RENOVACION_PScript5(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -207,6 +209,7 @@ Partial Module RH_VIDALEY
             doc2.Close()
         Catch ex As Exception
             doc2.Close()
+            Throw
         End Try
     End Sub
 
@@ -228,9 +231,10 @@ Partial Module RH_VIDALEY
                 InicializaVariables()
                 vRamo = "VIDA LEY"
                 If page_content.IndexOf("LIQUIDACION  DE  PRIMA") > -1 Then
-                    ' The first-layout fields are always parsed before the "ERR" check. If one of
-                    ' them throws, the reader is closed before the fallback below can run.
+                    ' The first-layout fields are parsed only when the "Asegurado Asegurado" line
+                    ' is found; otherwise the fallback below runs.
                     vCliente = fDevuelveLinea(page_content, "Asegurado Asegurado", 0, 1).Trim
+                    If vCliente <> "ERR" Then
                     posini = page_content.IndexOf("Vigencia  : ") + 2
                     posini = General.PosicionCadena(posini, page_content, "Vigencia  :")
                     posfin = page_content.IndexOf("al", posini)
@@ -251,8 +255,8 @@ Partial Module RH_VIDALEY
                     posfin = page_content.IndexOf(vbLf, posini)
                     vPrima = page_content.Substring(posini, posfin - posini).Trim
 
-                    ' The alternative layout overwrites every field set above.
-                    If vCliente = "ERR" Then
+                    ' The alternative layout sets every field itself.
+                    Else
                         vLIQ = General.KUTICHIY(0, posfin, page_content, "Nº ", vbLf)
                         vCliente = fDevuelveLinea(page_content, "Contratante", 0, 2).Trim
                         vTextoArchivo = fDevuelveLinea(page_content, "POLIZA", 0, 1).Trim
@@ -280,18 +284,19 @@ Partial Module RH_VIDALEY
                     vPrima = vTextoArchivo.Replace(": PRIMA NETA", "").Trim
                 End If
 
-                ' Unlike the other methods, these steps run for every page, so a page with neither
-                ' header still adds a row. That row gets the "01/01/1900" dates and whatever
-                ' values remain.
-                vFecIni = IIf(IsDate(vFecIni), vFecIni, "01/01/1900")
-                vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
-                LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia,
+                ' These steps run only for a page that carries one of the two headers.
+                If page_content.IndexOf("LIQUIDACION  DE  PRIMA") > -1 OrElse page_content.IndexOf("LIQUIDACION DE PRIMA") > -1 Then
+                    vFecIni = IIf(IsDate(vFecIni), vFecIni, "01/01/1900")
+                    vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
+                    LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia,
                                    "N", "0", "0", "0", "01/01/1900", "0", "", "0", "0")
-                LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExt, vRamo, xCia)
+                    LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExt, vRamo, xCia)
+                End If
             Next
             doc2.Close()
         Catch ex As Exception
             doc2.Close()
+            Throw
         End Try
     End Sub
 
@@ -376,6 +381,7 @@ Partial Module RH_VIDALEY
             doc2.Close()
         Catch ex As Exception
             doc2.Close()
+            Throw
         End Try
     End Sub
 End Module
