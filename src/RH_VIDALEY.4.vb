@@ -9,7 +9,7 @@ Partial Module RH_VIDALEY
     ''' </summary>
     Public Sub PACIFICO_VIDALEY_EXCLUSION_PSCRIPT(ByVal vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened before the Try, so a missing or unreadable file raises to the
-        ' caller instead of being swallowed.
+        ' caller.
         Dim reader As New PdfReader(vFilename)       'Leemos el pdf generado al cual le extraeremos datos
         Dim pageCount As Integer = reader.NumberOfPages   'Obtenemos el nro de pagina del pdf
 
@@ -84,6 +84,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -130,10 +131,13 @@ Partial Module RH_VIDALEY
                     If vPoliza = "ERR" Then
                         vPoliza = General.KUTICHIY(0, posfin, currentText, "Nº  ", " ")
                     End If
+                    If vPoliza = "ERR" Then
+                        vPoliza = ""
+                    End If
 
                     ' A result over 10 characters is cut at its first space. If it has no space,
-                    ' Substring receives length -1 and throws into the Catch.
-                    If vPoliza.Length > 10 Then
+                    ' it is kept whole.
+                    If vPoliza.Length > 10 AndAlso vPoliza.IndexOf(" ") > -1 Then
                         vPoliza = vPoliza.Substring(0, vPoliza.IndexOf(" "))
                     End If
                     vPoliza = vPoliza.Replace(",", "")
@@ -153,6 +157,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -197,6 +202,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -230,7 +236,7 @@ Partial Module RH_VIDALEY
                 If currentText.IndexOf("Certificado de Seguro") > -1 Then
                     posini = General.PosicionCadena(0, currentText, "Nombre del Trabajador Asegurado") + 1
                     ' This takes a fixed 12 characters. If fewer remain, Substring throws, and the
-                    ' Catch absorbs it.
+                    ' Catch closes the reader and raises it to the caller.
                     vLIQ = currentText.Substring(posini, 12).Trim
                     posini = General.PosicionCadena(0, currentText, "Póliza de Vida Ley N° ")
                     posfin = currentText.IndexOf(",", posini)
@@ -243,6 +249,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -289,6 +296,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -333,6 +341,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -441,6 +450,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -508,6 +518,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
