@@ -65,6 +65,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -109,6 +110,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -157,6 +159,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -207,6 +210,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -268,6 +272,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -316,6 +321,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
@@ -354,6 +360,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
     Public Sub POSITIVA_VIDALEY_FACTURA(vFilename As String, vTipodoc As String, xCia As String)
@@ -384,6 +391,7 @@ Partial Module RH_VIDALEY
             con.Close()
         Catch ex As Exception
             con.Close()
+            Throw
         End Try
     End Sub
 
