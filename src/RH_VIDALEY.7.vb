@@ -2,7 +2,7 @@ Partial Module RH_VIDALEY
 
     Public Sub PROTECTA_VIDALEY_INCLUSION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened before the Try. A missing or unreadable PDF therefore throws to the
-        ' caller, while any error during parsing is swallowed by the Catch below.
+        ' caller, and any error during parsing is passed on to the caller by the Catch below.
         Dim reader As New iTextSharp.text.pdf.PdfReader(vFilename)
         Dim pagecount As Integer = reader.NumberOfPages
         Dim text As String
@@ -15,7 +15,7 @@ Partial Module RH_VIDALEY
         Dim dict As New Dictionary(Of String, String)
         dict = reader.Info
         ' If a label is missing, IndexOf returns -1 and Substring throws. The Catch then stops
-        ' processing the remaining pages without reporting anything. The reader is closed on both
+        ' processing the remaining pages and passes the error to the caller. The reader is closed on both
         ' paths.
         Try
             ' Each page is parsed on its own, so every matching page adds its own record.
@@ -62,6 +62,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_INCLUSION_MS2010(vFilename As String, vTipodoc As String, xCia As String)
@@ -132,6 +133,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_EXCLUSION(vFilename As String, vTipodoc As String, xCia As String)
@@ -220,11 +222,12 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
     ''' Word files are not opened. The policy number comes from the file name alone, and any failure
-    ''' is ignored without a record.
+    ''' is passed on without a record.
     ''' </summary>
     Public Sub PROTECTA_VIDALEY_CONDICIONESCOBERTURAS_Word(vFilename As String, vTipodoc As String, xCia As String)
 
@@ -242,6 +245,7 @@ Partial Module RH_VIDALEY
             vLIQ = vPoliza
             LlenaMatriz_IA(vPoliza, vLIQ, vTipodoc, vLIQ, vFilename, extension, vRamo, xCia)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_ENDOSO(vFilename As String, vTipodoc As String, xCia As String)
@@ -281,6 +285,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_CERTIFICADO_DE_SEGURO(vFilename As String, vTipodoc As String, xCia As String)
@@ -315,6 +320,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_CONST_EXCLUSION(vFilename As String, vTipodoc As String, xCia As String)
@@ -349,6 +355,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_ENDOSO_PDFium(vFilename As String, vTipodoc As String, xCia As String)
@@ -387,6 +394,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_RELACIONASEGURADOS(vFilename As String, vTipodoc As String, xCia As String)
@@ -445,6 +453,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_CONDICIONESPARTICULARES_NINGUNO(vFilename As String, vTipodoc As String, xCia As String)
@@ -489,6 +498,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub PROTECTA_VIDALEY_CONDICIONESPARTICULARES(vFilename As String, vTipodoc As String, xCia As String)
@@ -538,6 +548,7 @@ Partial Module RH_VIDALEY
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 End Module
