@@ -71,10 +71,11 @@ Partial Module RH_VIDALEY
             Next
             pdfReader.Close()
         Catch x As Exception
-            ' Any exception ends the rest of the file without notice. This includes Substring on a
-            ' label or line break that was not found. Records already added for earlier pages
-            ' stay.
+            ' Any exception ends the rest of the file and is passed on to the caller once the
+            ' reader is closed. This includes Substring on a label or line break that was not
+            ' found. Records already added for earlier pages stay.
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Sub MAPFRE_VIDALEY_EXCLUSION_Crystal(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -143,6 +144,7 @@ Partial Module RH_VIDALEY
             pdfReader.Close()
         Catch x As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -176,8 +178,8 @@ Partial Module RH_VIDALEY
                 Dim Valores As String()
                 ' The line after "VIDA EN GRUPO" must begin with the policy number and then the
                 ' settlement number, with one space between them. Splitting on a single space
-                ' gives empty entries wherever spaces repeat. Fewer than two entries throws, the
-                ' Catch absorbs it, and nothing is recorded.
+                ' gives empty entries wherever spaces repeat. Fewer than two entries throws, nothing
+                ' is recorded, and the Catch passes the error on after closing the reader.
                 Valores = System.Text.RegularExpressions.Regex.Split(Linea, " ")
                 vLIQ = Valores(1)
                 vPoliza = Valores(0)
@@ -196,6 +198,7 @@ Partial Module RH_VIDALEY
             pdfReader.Close()
         Catch x As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Sub MAPFRE_VIDALEY_CERTIFICADO_CRYSTAL(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -232,6 +235,7 @@ Partial Module RH_VIDALEY
             pdfReader.Close()
         Catch x As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Sub MAPFRE_VIDALEY_CONSTANCIA(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -267,6 +271,7 @@ Partial Module RH_VIDALEY
             pdfReader.Close()
         Catch x As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
     Sub MAPFRE_VIDALEY_POLIZA(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
@@ -307,6 +312,7 @@ Partial Module RH_VIDALEY
             pdfReader.Close()
         Catch x As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
