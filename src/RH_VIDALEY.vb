@@ -70,7 +70,7 @@ Partial Module RH_VIDALEY
     Public Sub CHUBB_VIDALEY_RENOVACION(ByVal vFilename As String, ByVal vTipodoc As String, ByVal xCia As String)
 
         ' The reader is opened outside the Try, so an unreadable or missing file raises to the
-        ' caller instead of being swallowed below.
+        ' caller.
         Dim pdfDoc As New PdfReader(vFilename)
         Dim pages As Integer
         Dim currentpage As String
@@ -130,6 +130,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -190,6 +191,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -261,6 +263,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -328,6 +331,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -379,6 +383,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -401,10 +406,11 @@ Partial Module RH_VIDALEY
 
         Try
 
+            InicializaVariables()
+
             For i As Int32 = 1 To pages
                 Dim objetivo As ITextExtractionStrategy = New SimpleTextExtractionStrategy
                 currentpage = PdfTextExtractor.GetTextFromPage(pdfDoc, i, objetivo)  'Extraemos todo el texto incluido el ODT
-                InicializaVariables()
 
                 vRamo = constvRamo
                 ' Every page that carries the marker writes its own register record; the loop does
@@ -453,12 +459,13 @@ Partial Module RH_VIDALEY
 
             Next
 
-            ' Written once after the loop, using whatever values the last page left. The fields
-            ' are reset on every page, so a last page without the marker leaves them empty.
+            ' Written once after the loop, using the values of the last page that carried the
+            ' marker.
             LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExtension, vRamo, xCia)
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -548,6 +555,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
@@ -625,6 +633,7 @@ Partial Module RH_VIDALEY
             pdfDoc.Close()
         Catch ex As Exception
             pdfDoc.Close()
+            Throw
         End Try
 
 
