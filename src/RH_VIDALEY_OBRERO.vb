@@ -68,7 +68,7 @@ Module RH_VIDALEY_OBRERO
         data = drPDF.Info
 
         ' Any exception on a page ends the whole file. Records already added for earlier pages
-        ' stay, later pages are skipped, and the error is not raised to the caller. The reader is
+        ' stay, later pages are skipped, and the error is raised to the caller. The reader is
         ' opened outside the Try, so an unreadable path still reaches the caller.
         Try
 
@@ -145,6 +145,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -227,6 +228,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -294,6 +296,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -359,6 +362,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -441,6 +445,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -557,6 +562,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -623,6 +629,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -734,6 +741,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -810,6 +818,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
     End Sub
 
@@ -922,6 +931,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
 
@@ -984,6 +994,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -1049,6 +1060,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
         End Try
 
     End Sub
@@ -1137,6 +1149,7 @@ Module RH_VIDALEY_OBRERO
 
         Catch ex As Exception
             drPDF.Close()
+            Throw
 
         End Try
 
