@@ -79,7 +79,7 @@ Partial Module CiaRamoTipo
                         End If
                     Case ".XLSM"
                         vArchivo = IO.Path.GetFileNameWithoutExtension(Foundfile).ToUpper
-                        If vArchivo.Substring(0, 2).ToUpper = "P_" Then
+                        If vArchivo.StartsWith("P_") Then
                             ' The part after the first "_" is the policy. "P_12345_X" gives
                             ' "12345". With no separate settlement in the name, the policy is used
                             ' for both.
@@ -239,6 +239,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     '----------------------
@@ -322,6 +323,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub MAPFRE_SCTR_SALUD_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
@@ -385,6 +387,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub MAPFRE_SCTR_PENSION_INCLUSION(vFilename As String, vTipodoc As String, xCia As String)
@@ -453,6 +456,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 
@@ -525,6 +529,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     Public Sub MAPFRE_SCTR_SALUD_INCLUSION(vFilename As String, vTipodoc As String, xCia As String)
@@ -589,6 +594,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 End Module
