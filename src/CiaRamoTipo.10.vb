@@ -99,6 +99,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -218,6 +219,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -271,6 +273,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -311,6 +314,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -353,6 +357,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -401,6 +406,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -444,6 +450,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -486,6 +493,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -594,6 +602,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
