@@ -62,6 +62,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -111,6 +112,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -173,6 +175,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -239,6 +242,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -295,6 +299,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -350,6 +355,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -404,6 +410,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -463,6 +470,7 @@ Partial Module CiaRamoTipo
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
     End Sub
 End Module
