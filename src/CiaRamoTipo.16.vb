@@ -154,7 +154,7 @@ Partial Module CiaRamoTipo
             Next
 
             ' The reader is released before the summary entry is written. If any page throws, the
-            ' catch only closes the reader, so later pages are skipped silently, while entries
+            ' catch closes the reader and passes the error on, so later pages are skipped, while entries
             ' already added by LlenaMatriz_SP remain.
             pdfReader.Close()
 
@@ -176,6 +176,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -319,6 +320,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -385,6 +387,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -447,6 +450,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -505,6 +509,7 @@ Partial Module CiaRamoTipo
 
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
 
