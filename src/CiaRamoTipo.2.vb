@@ -10,7 +10,7 @@ Partial Module CiaRamoTipo
 
     Public Sub MAPFRE_SCTR_SALUD_EXCLUSION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so a missing or unreadable file raises to the
-        ' caller instead of being swallowed.
+        ' caller.
         Dim pdfReader As New PdfReader(vFilename)
         Dim NumeroPaginas As Integer = pdfReader.NumberOfPages()
         Dim LineaTexto As String
@@ -114,6 +114,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -158,6 +159,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -207,6 +209,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -252,6 +255,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -293,6 +297,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -346,6 +351,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -393,6 +399,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -475,6 +482,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -519,6 +527,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -607,6 +616,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -668,6 +678,7 @@ Partial Module CiaRamoTipo
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
