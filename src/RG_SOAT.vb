@@ -34,6 +34,7 @@ Module RG_SOAT
     ''' </summary>
     Public Sub InicializaVariables()
         vPoliza = ""
+        vCliente = ""
         vRamo = ""
         vMoneda = ""
         vTieneEmision = ""
@@ -57,7 +58,7 @@ Module RG_SOAT
     ''' </summary>
     Public Sub INTERSEGURO_SOAT_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so an unreadable or missing file throws to the
-        ' caller instead of being swallowed.
+        ' caller.
         Dim reader As iTextSharp.text.pdf.PdfReader = New iTextSharp.text.pdf.PdfReader(vFilename)
         Dim NumeroPginas As Integer = reader.NumberOfPages ' determinamos el nmero de pginas del pdf
         Dim vtexto As String
@@ -123,6 +124,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -185,6 +187,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -242,7 +245,7 @@ Module RG_SOAT
                     VObs = VObs & "//" & fDevuelvePalabraATRAS(vtexto, posini, "S/", Chr(10)).ToUpper
                     vBuscar = fDevuelvePalabraATRAS(vtexto, posini + 3, "/", Chr(10)).ToUpper
                     ' This drops the last three characters. A value shorter than three makes Left
-                    ' throw, and the file is skipped silently.
+                    ' throw, and the file is skipped with the error passed on.
                     VObs = VObs & "//" & Left(vBuscar, vBuscar.Length - 3)
                     vFecIni = IIf(IsDate(vFecIni), vFecIni, "01/01/1900")
                     vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
@@ -254,6 +257,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -315,6 +319,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -376,6 +381,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
@@ -441,6 +447,7 @@ Module RG_SOAT
             reader.Close()
         Catch ex As Exception
             reader.Close()
+            Throw
         End Try
 
     End Sub
