@@ -45,7 +45,7 @@ Module RG_TRANS_IMPORTACION
     ''' cleared here and set again on every page.
     ''' </summary>
     Sub InicializaVariables()
-        vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
+        vPoliza = "" : vCliente = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
         vSumaasegurada = "0" : vInteres = "" : vFecIni = "" : vFecFin = "" : posini = 1 : posfin = 1 : vFecFinXX = ""
         vCaracter = "" : VObs = ""
 
@@ -128,6 +128,7 @@ Module RG_TRANS_IMPORTACION
             ' Any exception ends the parse after closing the reader. Registrations already made
             ' are not undone here, and the caller gets no signal.
             oReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -191,6 +192,7 @@ Module RG_TRANS_IMPORTACION
 
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
 
     End Sub
