@@ -43,7 +43,7 @@ Module RG_TRANS_NACIONAL
     ''' that no instalment has been read.
     ''' </summary>
     Sub InicializaVariables()
-        vPoliza = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
+        vPoliza = "" : vCliente = "" : vRamo = "" : vMoneda = "" : vTieneEmision = "" : vLIQ = "" : vPrima = "" : vPrimaTOTAL = ""
         vSumaasegurada = "0" : vInteres = "" : vFecIni = "" : vFecFin = "" : posini = 1 : posfin = 1 : vFecFinXX = ""
         vCaracter = "" : VObs = ""
 
@@ -159,6 +159,7 @@ Module RG_TRANS_NACIONAL
 
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -220,6 +221,7 @@ Module RG_TRANS_NACIONAL
 
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -315,6 +317,7 @@ Module RG_TRANS_NACIONAL
 
         Catch ex As Exception
             oReader.Close()
+            Throw
         End Try
 
     End Sub
