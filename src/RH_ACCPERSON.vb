@@ -55,7 +55,7 @@ Module RH_ACCPERSON
     ''' </summary>
     Sub MAPFRE_ACCPERSON_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened before the Try, so a missing or unreadable file raises to the
-        ' caller instead of being swallowed below.
+        ' caller.
         Dim pdfReader As New PdfReader(vFilename)
         Dim pdfPageCount = pdfReader.NumberOfPages
         Dim completo As String, VPLIQ As String = "", linea As String = "", VFechaTexto As String = ""
@@ -135,6 +135,7 @@ Module RH_ACCPERSON
             ' Any failure while reading or recording ends the document without a message. Calls
             ' already made to LlenaMatriz_SP or LlenaMatriz_IA are not undone here.
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -196,6 +197,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -256,6 +258,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -312,6 +315,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -373,6 +377,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -424,6 +429,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -468,6 +474,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -509,6 +516,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -592,6 +600,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -698,6 +707,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -768,6 +778,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -834,6 +845,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -898,6 +910,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -963,6 +976,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -1021,6 +1035,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -1069,6 +1084,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -1111,6 +1127,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
@@ -1155,6 +1172,7 @@ Module RH_ACCPERSON
             pdfReader.Close()
         Catch ex As Exception
             pdfReader.Close()
+            Throw
         End Try
     End Sub
 
