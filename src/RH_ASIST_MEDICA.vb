@@ -78,7 +78,7 @@ Module RH_ASIST_MEDICA
     '++++++++   <<<<<<<<  <<<<<<<<   MAPFRE >>>>>>>      >>>>>>>>   >>>>>>>>>
     Sub MAPFRE_ASIS_MEDICA_RENOVACION(vFilename As String, vTipodoc As String, xCia As String)
         ' The reader is opened outside the Try, so a missing or unreadable file throws to the
-        ' caller instead of being swallowed below.
+        ' caller.
         Dim objReader As New PdfReader(vFilename)
         Dim i As Integer = objReader.NumberOfPages
         Dim currentText As String
@@ -245,6 +245,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -402,6 +403,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
     End Sub
@@ -555,6 +557,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -602,6 +605,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -712,6 +716,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -794,6 +799,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -856,6 +862,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -944,6 +951,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -988,6 +996,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1029,6 +1038,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1070,6 +1080,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1139,6 +1150,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1231,6 +1243,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1291,6 +1304,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1360,6 +1374,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1439,6 +1454,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1533,6 +1549,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1647,6 +1664,7 @@ Module RH_ASIST_MEDICA
             objReader.Close()
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
     End Sub
     '+++++++++++++++++++++++++++++++++++++++++++++ RIMAC - JASPER+++++++++++++++++++++++++++++++++++++++++++++++++
@@ -1715,6 +1733,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1808,6 +1827,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1901,6 +1921,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -1959,6 +1980,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2007,6 +2029,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2054,13 +2077,14 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
     End Sub
     ''' <summary>
     ''' No PDF is opened. The policy comes from the file name through NumeroPoliza_de_Archivo, and
-    ''' any error is swallowed without recording.
+    ''' any error is passed on without recording.
     ''' </summary>
     Sub RIMAC_ASIS_MEDICA_INFORME_HISTORICO_PDFCreator(vFilename As String, vTipodoc As String, xCia As String)
 
@@ -2083,6 +2107,7 @@ Module RH_ASIST_MEDICA
 
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -2162,6 +2187,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2227,6 +2253,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2359,6 +2386,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2427,6 +2455,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
@@ -2434,7 +2463,7 @@ Module RH_ASIST_MEDICA
 
     ''' <summary>
     ''' No PDF is opened. The policy comes from the file name and is indexed under vTipodoc, and any
-    ''' error is swallowed.
+    ''' error is passed on.
     ''' </summary>
     Sub RIMAC_ASIS_MEDICA_PLANBENEFICIOS(vFilename As String, vTipodoc As String, xCia As String)
 
@@ -2454,6 +2483,7 @@ Module RH_ASIST_MEDICA
             Call LlenaMatriz_IA(vPoliza, vLIQ, vTipodoc, vLIQ, vFilename, extn, vRamo, xCia)
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -2461,7 +2491,7 @@ Module RH_ASIST_MEDICA
 
     ''' <summary>
     ''' Same as RIMAC_ASIS_MEDICA_PLANBENEFICIOS: the policy comes from the file name, nothing is
-    ''' read from the PDF, and errors are swallowed.
+    ''' read from the PDF, and errors are passed on.
     ''' </summary>
     Sub RIMAC_ASIS_MEDICA_CONDICIONADO(vFilename As String, vTipodoc As String, xCia As String)
 
@@ -2481,6 +2511,7 @@ Module RH_ASIST_MEDICA
             Call LlenaMatriz_IA(vPoliza, vLIQ, vTipodoc, vLIQ, vFilename, extn, vRamo, xCia)
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -2521,6 +2552,7 @@ Module RH_ASIST_MEDICA
 
         Catch ex As Exception
             objReader.Close()
+            Throw
         End Try
 
 
