@@ -7,7 +7,7 @@ Partial Module RH_VIDALEY
     Public Sub RIMAC_VIDALEY_AJUSTENEGATIVO(vFilename As String, vTipodoc As String, xCia As String)
         Dim vTexto As String
         ' The reader is created outside the Try, so a missing or unreadable file raises to the
-        ' caller. Every other failure below is swallowed.
+        ' caller. Every other failure below is passed on too.
         Dim objreader As New PdfReader(vFilename)
         Dim pages As Integer = objreader.NumberOfPages
         ' The extension is stored without its dot and in upper case, so "file.pdf" gives "PDF".
@@ -72,6 +72,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -124,6 +125,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -179,6 +181,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -211,6 +214,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -241,6 +245,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -285,6 +290,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -323,6 +329,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -356,6 +363,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 
@@ -389,6 +397,7 @@ Partial Module RH_VIDALEY
             objreader.Close()
         Catch ex As Exception
             objreader.Close()
+            Throw
         End Try
     End Sub
 End Module
