@@ -210,6 +210,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -267,6 +268,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -424,6 +426,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -504,6 +507,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -584,6 +588,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -658,6 +663,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
@@ -744,6 +750,7 @@ Partial Module RH_VIDALEY
             _Reader.Close()
         Catch ex As Exception
             _Reader.Close()
+            Throw
         End Try
         '---
     End Sub
