@@ -16,6 +16,7 @@ Public Class ClasificacionTests
         Dim carpeta = CarpetaNueva()
         CrearPdf(carpeta & "liquidacion.pdf", Nothing, RenovacionMapfreEps("9100001"))
         CrearPdf(carpeta & "R_liquidacion.pdf", Nothing, RenovacionMapfreEps("9100001"))
+        CrearPdf(carpeta & "X.pdf", Nothing, RenovacionMapfreEps("9100001"))
         CrearPdf(carpeta & "C_9100001_1.pdf", "Mozilla/5.0 (X11; Linux x86_64)", "CLI-9100001-1")
         CrearPdf(carpeta & "C_9100001_2.pdf", "PDFCreator 2.4.0", "CLI-9100001-2")
 

@@ -153,6 +153,20 @@ Public Class LectoresGeneralesTests
         Assert.Equal("4401001|4401001|CONVENIO|4401001|PDF|PDF|DOMICILIARIO|PACIFICO", Campos(Procedimientos.vMtz_IA(0), ruta))
     End Sub
 
+    ''' <summary>A home renewal whose particulars carry none of the insured-amount labels records 0 as the amount.</summary>
+    <Fact>
+    Public Sub DomiciliarioPositivaRenovacionSinSumaAsegurada()
+        Poliza("POSITIVA", "DOMICILIARIO", Nothing, "4401201")
+        Dim e = Leer("R_4401201.pdf", Nothing,
+            "LA POSITIVA SEGUROS - DOMICILIARIO" & vbLf & "ENDOSO DE RENOVACIÓN Nº 7701201" & vbLf & "Póliza N° 4401201" & vbLf &
+            "Razón Social: EMPRESA DOCE SAC" & vbLf & "Vigencia Inicio: 03/01/2024 Término: 03/01/2025 12:00" & vbLf &
+            "Prima Comercial US$ 300.00" & vbLf & "Ubicación de riesgo: Av. Lima 100" & vbLf & "CONDICIONES PARTICULARES" & vbLf &
+            "Dirección Av. Lima 100" & vbLf & "Edificio de material noble" & vbLf & "fin")
+        Assert.StartsWith("POSITIVA/DOMICILIARIO/RENOVACION/POSITIVA_DOMICILIARIO_RENOVACION#,#", e)
+        Assert.Equal("0", Split(Procedimientos.vMtz_SP(0), "#,#")(18))
+        Assert.Equal(300D, Grabar("4401201", "7701201"))
+    End Sub
+
     <Fact>
     Public Sub MultiriesgoPositivaInclusion()
         Poliza("POSITIVA", "MULTIRIESGO NEGOCIOS", Nothing, "4401101")

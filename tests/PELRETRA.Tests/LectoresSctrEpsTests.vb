@@ -38,4 +38,33 @@ Public Class LectoresSctrEpsTests
         Assert.Equal("8800601|MAR 2025|CONSTANCIA|MAR 2025|PDF|PDF|SALUD|POSITIVA", Campos(Procedimientos.vMtz_IA(0), ruta))
     End Sub
 
+    ''' <summary>A RIMAC health renewal (JasperReports): the settlement follows "LIQUIDACION DE PRIMA N°"
+    ''' after a space, and the client is the next line.</summary>
+    <Fact>
+    Public Sub RimacSaludRenovacionJasper()
+        Dim carpeta = CarpetaNueva(), ruta = carpeta & "R_9201401.pdf"
+        CrearPdf(ruta, "JasperReports Library version 6.5.1", "RIMAC SEGUROS - SCTR SALUD" & vbLf & "POLIZA N° 9201401" & vbLf &
+                 "RENOVACION - LIQUIDACION DE PRIMA N° 7701401" & vbLf & "MINERA DEL SUR S.A.C." & vbLf & "Vencimiento" & vbLf &
+                 "01/03/2025 al 01/03/2026" & vbLf & "SEDE LIMA" & vbLf & "Prima Comercial Total" & vbLf & "Afectos" & vbLf &
+                 "Inafectos" & vbLf & "1,000.00" & vbLf & "fin")
+
+        Assert.StartsWith("RIMAC/SALUD/RENOVACION/RIMAC_SCTR_SALUD_RENOVACION_JASPER#,#", Assert.Single(ClasificarYLeer(carpeta)))
+        Assert.Equal("9201401|01/03/2025|01/03/2026|1,000.00||7701401|SOL|NO|PDF|MINERA DEL SUR S.A.C.|RENOVACION|SALUD|RIMAC|N|0|0|0|01/01/1900|0||0|0",
+                     Campos(Procedimientos.vMtz_SP(0), ruta))
+    End Sub
+
+    ''' <summary>A RIMAC EPS inclusion: the validity reads "VIGENCIA : start A end", so the end date
+    ''' starts 13 characters after the start date.</summary>
+    <Fact>
+    Public Sub RimacEpsInclusion()
+        Dim carpeta = CarpetaNueva(), ruta = carpeta & "I_9201501.pdf"
+        CrearPdf(ruta, Nothing, "RIMAC EPS" & vbLf & "LIQUIDACION NRO 7701501" & vbLf & "Nº CONTRATO CONTRATANTE" & vbLf & "a" & vbLf & "b" & vbLf &
+                 "c" & vbLf & "9201501" & vbLf & "MINERA DEL SUR S.A.C." & vbLf & "VIGENCIA : 01/03/2025 A 31/03/2025" & vbLf & "Pag. 1" & vbLf &
+                 "7701501 INCLUSION" & vbLf & "INGRESO DE SOLICITUD" & vbLf & "x" & vbLf & "y" & vbLf & "350.00" & vbLf & "fin")
+
+        Assert.StartsWith("RIMAC EPS/EPS/INCLUSION/RIMAC_EPS_EPS_INCLUSION#,#", Assert.Single(ClasificarYLeer(carpeta)))
+        Assert.Equal("9201501|01/03/2025|31/03/2025|350.00||7701501|DOL|NO|PDF|MINERA DEL SUR S.A.C.|INCLUSION|EPS|RIMAC EPS|N|0|0|0|01/01/1900|0||0|0",
+                     Campos(Procedimientos.vMtz_SP(0), ruta))
+    End Sub
+
 End Class
