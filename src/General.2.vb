@@ -472,25 +472,25 @@ Partial Module General
         Dim vpoliza As String = ""
         Dim vCia As String = ""
         Dim vRamo As String = ""
-        Dim vContratante As String = ""
         Dim vMoneda As String = ""
-        Dim vEmpresa As String = ""
+        Dim vTieneEmision As String = ""
+        Dim vLIQ As String = ""
         Dim vfecha_desde As Date
         Dim vfecha_hasta As Date
-        Dim vValor As Double
-        Dim vMonto As Double
-        Dim vAnexoBeneficio As Double
+        Dim vPrima As Double
+        Dim vPrimaTOTAL As Double
+        Dim vPrimaPoliza As Double
         Dim vArchivo_PDF As String = ""
         Dim vclasificacion As String = ""
         Dim vCliente As String = ""
-        Dim vSubProducto As String = ""
-        Dim vPja_Tasa_Renumerar As Double
+        Dim vFinanciado As String = ""
+        Dim vInicial As Double
         Dim vnumeroCupon As String = ""
-        Dim vPrimaNeta As Double
-        Dim vFechaEmision As Date
-        Dim vPrimaTotal As Double
-        Dim vCapital As Double
-        Dim vLineas As String = ""
+        Dim vImportePrimeraLetra As Double
+        Dim vFechaVencimiento As Date
+        Dim vSumaAsegurada As Double
+        Dim vInteres As Double
+        Dim vObs As String = ""
         Dim vtipoSOAT As String = ""
         Dim vMensajesSacs As String = ""
 
@@ -499,11 +499,11 @@ Partial Module General
 
 
         For j As Integer = 0 To cMtz_SP
-            Call AsignaVariablesSP(j, vpoliza, vfecha_desde, vfecha_hasta, vValor, vMonto, vEmpresa, vContratante, vMoneda, _
-                                   vArchivo_PDF, vCliente, vclasificacion, vRamo, vCia, vSubProducto, vPja_Tasa_Renumerar, _
-                                   vnumeroCupon, vPrimaNeta, vFechaEmision, vPrimaTotal, vLineas, vCapital, vAnexoBeneficio)
+            Call AsignaVariablesSP(j, vpoliza, vfecha_desde, vfecha_hasta, vPrima, vPrimaTOTAL, vLIQ, vMoneda, vTieneEmision, _
+                                   vArchivo_PDF, vCliente, vclasificacion, vRamo, vCia, vFinanciado, vInicial, _
+                                   vnumeroCupon, vImportePrimeraLetra, vFechaVencimiento, vSumaAsegurada, vObs, vInteres, vPrimaPoliza)
 
-            vMensaje = ValidaVariables(vpoliza, vCia, vRamo, vContratante, vMoneda, vEmpresa, vValor, vfecha_desde, vfecha_hasta, vLineas)
+            vMensaje = ValidaVariables(vpoliza, vCia, vRamo, vMoneda, vTieneEmision, vLIQ, vPrima, vfecha_desde, vfecha_hasta, vObs)
 
             If vMensaje = "OK" Then
 
@@ -515,9 +515,9 @@ Partial Module General
                             Dim antA As Integer = 0
                             Dim antB As Integer = 0
                             ' For SOAT, the value KUTICHIY returns for the markers "PLACA:" and
-                            ' "//" in vLineas is passed to RenumeraSOAT. The policy string is not
+                            ' "//" in vObs is passed to RenumeraSOAT. The policy string is not
                             ' split.
-                            vtipoSOAT = KUTICHIY(antA, antB, vLineas, "PLACA:", "//")
+                            vtipoSOAT = KUTICHIY(antA, antB, vObs, "PLACA:", "//")
 
                             vMensaje = nSp.RenumeraSOAT(vtipoSOAT, vCia, vpoliza)
 
@@ -542,17 +542,17 @@ Partial Module General
                             End If
                         End If
 
-                        vMensaje = nSp.RenovacionPoliza(vpoliza, vfecha_desde, vfecha_hasta, vValor, vEmpresa, vContratante, vMoneda, _
-                                                        vRamo, vUSUARIO_SACS, vSubProducto, vPja_Tasa_Renumerar, vnumeroCupon, _
-                                                        vPrimaNeta, vFechaEmision, vPrimaTotal, vLineas, _
-                                                        vCapital, vMensajesSacs, vAnexoBeneficio)
+                        vMensaje = nSp.RenovacionPoliza(vpoliza, vfecha_desde, vfecha_hasta, vPrima, vLIQ, vMoneda, vTieneEmision, _
+                                                        vRamo, vUSUARIO_SACS, vFinanciado, vInicial, vnumeroCupon, _
+                                                        vImportePrimeraLetra, vFechaVencimiento, vSumaAsegurada, vObs, _
+                                                        vInteres, vMensajesSacs, vPrimaPoliza)
 
                     Case "INCLUSION", "EXCLUSION"
 
-                        vMensaje = nSp.EndosoPoliza(vpoliza, vclasificacion, vValor, vMonto, vEmpresa, vContratante, vMoneda, vRamo,
-                                                    vUSUARIO_SACS, vLineas, vMensajesSacs)
+                        vMensaje = nSp.EndosoPoliza(vpoliza, vclasificacion, vPrima, vPrimaTOTAL, vLIQ, vMoneda, vTieneEmision, vRamo,
+                                                    vUSUARIO_SACS, vObs, vMensajesSacs)
                     Case "AJUSTE POSITIVO", "AJUSTE NEGATIVO"
-                        vMensaje = nSp.AjustePoliza(vpoliza, vclasificacion, vValor, vEmpresa, vContratante, vMoneda, _
+                        vMensaje = nSp.AjustePoliza(vpoliza, vclasificacion, vPrima, vLIQ, vMoneda, vTieneEmision, _
                                                     vRamo, vUSUARIO_SACS, vMensajesSacs)
                 End Select
                 ' This runs for every validated row that gets here, including one whose
@@ -564,7 +564,7 @@ SalirD1:
                     ' Errors containing "Existe el número de liquidación" are neither logged in
                     ' the error matrix nor prefixed with the file name.
                     If Not (fExistWord(vMensaje, "Existe el número de liquidación")) Then
-                        Call LlenaMatriz_IAERROR(vpoliza, vEmpresa, vclasificacion, vArchivo_PDF, vMensaje)
+                        Call LlenaMatriz_IAERROR(vpoliza, vLIQ, vclasificacion, vArchivo_PDF, vMensaje)
                         vMensaje = IO.Path.GetFileName(vArchivo_PDF) & " / SACS: " & vMensaje
                     End If
                 End If
@@ -576,7 +576,7 @@ SalirD1:
 
             ' Every row is reported, with successful ones carrying "OK". After an "old//new"
             ' split, vpoliza already holds the new number.
-            Call LlenaMatriz_SPMAIL(vCia, vRamo, vCliente, vpoliza, vnumeroCupon, vEmpresa, vMensajesSacs, vMensaje)
+            Call LlenaMatriz_SPMAIL(vCia, vRamo, vCliente, vpoliza, vnumeroCupon, vLIQ, vMensajesSacs, vMensaje)
         Next
 
         Exit Sub
@@ -587,20 +587,20 @@ SalirD1:
         Dim vMensaje As String = ""
         Dim nSp As New CapaNegocio.StoreProcedure
         Dim vpoliza As String = ""
-        Dim vtipo_archivo As String = ""
+        Dim vRamo As String = ""
         Dim vArchivo_Rigido As String = ""
         Dim vClasificacion As String = ""
         Dim vTipoDocumento As String = ""
-        Dim vCliente As String = ""
+        Dim vLIQ As String = ""
         Dim vMensajeSacs As String = ""
-        Dim vAPP As String = ""
+        Dim vCia As String = ""
         Dim Arr() As String
 
 
         If cMtz_IA = -1 Then Exit Sub
 
         For j As Integer = 0 To cMtz_IA
-            Call AsignaVariablesIA(j, vpoliza, vCliente, vClasificacion, vArchivo_Rigido, vMensajeSacs, vTipoDocumento, vtipo_archivo, vAPP)
+            Call AsignaVariablesIA(j, vpoliza, vLIQ, vClasificacion, vArchivo_Rigido, vMensajeSacs, vTipoDocumento, vRamo, vCia)
 
             ' As in GrabarMatriz_SP, only the part after "//" is used as the policy.
             If vpoliza.IndexOf("//") > -1 Then
@@ -608,20 +608,20 @@ SalirD1:
                 vpoliza = Arr(1)
             End If
 
-            vMensaje = ValidaVariablesIA(vpoliza, vCliente, vArchivo_Rigido)
+            vMensaje = ValidaVariablesIA(vpoliza, vLIQ, vArchivo_Rigido)
 
             ' When AdjuntosconError is not "OK", the attachment is neither uploaded nor reported,
             ' but the file is still queued to move.
-            If AdjuntosconError(vpoliza, vCliente) = "OK" Then
+            If AdjuntosconError(vpoliza, vLIQ) = "OK" Then
 
                 If vMensaje = "OK" Then
 
                     ' "MILAVAN" items go through the letter upload. Everything else is described
                     ' as "TipoDocumento: Clasificacion".
-                    If vAPP = "MILAVAN" Then
-                        vMensaje = nSp.IncluirAdjuntoCarta(vpoliza, vCliente, vClasificacion, vArchivo_Rigido, vMensajeSacs)
+                    If vCia = "MILAVAN" Then
+                        vMensaje = nSp.IncluirAdjuntoCarta(vpoliza, vLIQ, vClasificacion, vArchivo_Rigido, vMensajeSacs)
                     Else
-                        vMensaje = nSp.IncluirAdjunto(vpoliza, vCliente, vTipoDocumento & ": " & vClasificacion, vArchivo_Rigido, vMensajeSacs, vAMBIENTE, vUSUARIO_SACS)
+                        vMensaje = nSp.IncluirAdjunto(vpoliza, vLIQ, vTipoDocumento & ": " & vClasificacion, vArchivo_Rigido, vMensajeSacs, vAMBIENTE, vUSUARIO_SACS)
                     End If
 
 
@@ -629,7 +629,7 @@ SalirD1:
                         ' Only a successful upload flags the line of business and queues the file
                         ' to move. A failed one stays in place and appears in the report with its
                         ' file name.
-                        Call AsignarRamos_paraMail(vtipo_archivo)
+                        Call AsignarRamos_paraMail(vRamo)
                         Call LlenaMatriz_Moverfiles(vArchivo_Rigido, vTipoDocumento)
                     Else
                         vMensaje = IO.Path.GetFileName(vArchivo_Rigido) & " / SACS: " & vMensaje
@@ -640,7 +640,7 @@ SalirD1:
                 End If
 
 
-                Call LlenaMatriz_IAMAIL(vAPP, vpoliza, vTipoDocumento, vCliente, vMensaje)
+                Call LlenaMatriz_IAMAIL(vCia, vpoliza, vTipoDocumento, vLIQ, vMensaje)
             Else
                 Call LlenaMatriz_Moverfiles(vArchivo_Rigido, vTipoDocumento)
             End If
