@@ -1,15 +1,15 @@
--- Classification rules of the SCTR (pension, health) and EPS readers of CiaRamoTipo.9.vb to
--- CiaRamoTipo.16.vb (POSITIVA, PROTECTA, SANITAS, RIMAC, RIMAC EPS, MAPFRE EPS).
+-- Classification rules of the SCTR (pension, health) and EPS readers of POSITIVA, PROTECTA, SANITAS,
+-- RIMAC, RIMAC EPS and MAPFRE EPS (CiaRamoTipo.*.vb).
 -- Columns: company as the reader records it, line, type, creator text needed ('' for any),
 -- words that must all stand in the text (separated by '|'), reader routine.
 -- Where two readers share a layout, the narrower rule comes first (rules are tried in this order
 -- within the creator-named group and within the group without creator).
 
 INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
- -- POSITIVA (CiaRamoTipo.9); its joint constancia rule stands in 10_, before the pension constancia rule.
+ -- POSITIVA (CiaRamoTipo.PositivaProtecta); its joint constancia rule stands in 10_, before the pension constancia rule.
  ('POSITIVA', 'SALUD', 'CONSTANCIA', '', 'POSITIVA|CONSTANCIA|Contrato|VIGENCIA:', 'POSITIVA_SCTR_SALUD_CONSTANCIA'),
 
- -- PROTECTA (CiaRamoTipo.9)
+ -- PROTECTA (CiaRamoTipo.PositivaProtecta)
  ('PROTECTA', 'PENSION', 'RENOVACION', '', 'PROTECTA|Usuario:|Vigencia: Desde|Contrato:|AC-SCTR-|PRIMA TOTAL', 'PROTECTA_SCTR_PENSION_RENOVACION'),
  ('PROTECTA', 'PENSION', 'EXCLUSION', '', 'PROTECTA|NOTA DE CRÉDITO|RUC:|Vigencia Del|Pensi|Cliente|SUNAT', 'PROTECTA_SCTR_PENSION_EXCLUSION'),
  ('PROTECTA', 'PENSION', 'INCLUSION', '', 'PROTECTA|AVISO DE COBRANZA|AC-SCTR-|Vigencia: Desde |Contrato: |Usuario: |PRIMA TOTAL ', 'PROTECTA_SCTR_PENSION_INCLUSION'),
@@ -17,7 +17,7 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('PROTECTA', 'PENSION', 'CONSTANCIA', '', 'PROTECTA|CONSTANCIA|Pensión N°: |VIGENCIA: ', 'PROTECTA_SCTR_PENSION_CONSTANCIA'),
  ('PROTECTA', 'PENSION', 'CONTRATO', '', 'PROTECTA|CONTRATO|Póliza No. ', 'PROTECTA_SCTR_PENSION_CONTRATO'),
 
- -- SANITAS SCTR health (CiaRamoTipo.9, .10); the exclusion reader reads two layouts.
+ -- SANITAS SCTR health (CiaRamoTipo.PositivaProtecta, .Sanitas); the exclusion reader reads two layouts.
  ('SANITAS', 'SALUD', 'RENOVACION', '', 'SANITAS|Usuario:|Vigencia: Desde|Contrato:|PF-SCTR-', 'SANITAS_SCTR_SALUD_RENOVACION'),
  ('SANITAS', 'SALUD', 'INCLUSION', '', 'SANITAS|Usuario:|Vigencia: Desde|Contrato:|PF-SCTR-|CONCEPTO IMPORTE', 'SANITAS_SCTR_SALUD_INCLUSION'),
  ('SANITAS', 'SALUD', 'EXCLUSION', '', 'SANITAS PERÚ S.A. - EPS|ELECTRÓNICA|Señor(es): |Vigencia: |Contrato:|Op. Gravadas', 'SANITAS_SCTR_SALUD_EXCLUSION'),
@@ -29,13 +29,13 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('SANITAS', 'SALUDPENSION', 'CONSTANCIA', '', 'SANITAS|CONSTANCIA|VIGENCIA:|N°:', 'SANITAS_SALUDPENSION_CONSTANCIA'),
  ('SANITAS', 'SALUD', 'CONTRATO', '', 'SANITAS|SCTR – SALUD Nº ', 'SANITAS_SALUD_CONTRATO'),
 
- -- SANITAS EPS (CiaRamoTipo.10, .11): invoice and receipt pages share these labels.
+ -- SANITAS EPS (CiaRamoTipo.Sanitas, .SanitasRimacEps): invoice and receipt pages share these labels.
  ('SANITAS', 'EPS', 'RENOVACION', 'JasperReports', 'SANITAS|Fecha de Emisión:|Contrato:|Información Adicional:|IGV', 'SANITAS_EPS_RENOVACION_JasperReports_615'),
  ('SANITAS', 'EPS', 'RENOVACION', 'MigraDoc', 'SANITAS|FACTURA ELECTRÓNICA|Señor(es):|Vigencia: |Contrato: |EPS- 00|IGV PRECIO VENTA|UND ', 'SANITAS_EPS_RENOVACION_MIGRADOC'),
  ('SANITAS', 'EPS', 'RENOVACION', '', 'SANITAS|Fecha de Emisión:|Contrato:|Información Adicional:|IGV', 'SANITAS_EPS_RENOVACION'),
  ('SANITAS', 'EPS', 'COMPROBANTE', '', 'SANITAS|DETALLE DE COMPROBANTE|Contrato : |Fecha :', 'SANITAS_EPS_COMPROBANTE'),
 
- -- RIMAC EPS, EPS line (CiaRamoTipo.11, .12, .13)
+ -- RIMAC EPS, EPS line (CiaRamoTipo.SanitasRimacEps, .RimacEpsExclusionAjustes, .RimacEpsConstancias)
  ('RIMAC EPS', 'EPS', 'RENOVACION', 'JasperReports', 'RIMAC|LIQUIDACION NRO : |N° CONTRATO:|CONTRATANTE : |VIGENCIA : |INGRESO DE SOLICITUD : ', 'RIMAC_EPS_EPS_RENOVACION_JASPER'),
  ('RIMAC EPS', 'EPS', 'RENOVACION', '', 'RIMAC|LIQUIDACION NRO|Nº CONTRATO :|VIGENCIA : |INGRESO DE SOLICITUD :', 'RIMAC_EPS_EPS_RENOVACION'),
  ('RIMAC EPS', 'EPS', 'INCLUSION', 'JasperReports', 'RIMAC|LIQUIDACION NRO : |CONTRATO:|CONTRATANTE : |VIGENCIA : |INGRESO DE SOLICITUD : ', 'RIMAC_EPS_EPS_INCLUSION_JASPER'),
@@ -50,7 +50,7 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('RIMAC EPS', 'EPS', 'INFORME MOVIMIENTO AFILIADOS', '', 'RIMAC|INFORME  MOVIMIENTO RETROACTIVO DE AFILIADOS', 'RIMAC_EPS_EPS_INF_MOV_AFILIADO'),
  ('RIMAC EPS', 'SALUD', 'INFORME AFILIADOS', '', 'RIMAC|INFORME DE CONTROL DE AFILIADOS|MONEDA NUEVOS SOLES', 'RIMAC_EPS_EPS_INF_AFILIADO'),
 
- -- RIMAC SCTR exclusions and adjustments (CiaRamoTipo.11, .12, .14, .15): the health pages carry
+ -- RIMAC SCTR exclusions and adjustments (CiaRamoTipo.SanitasRimacEps, .RimacEpsExclusionAjustes, .RimacSaludRenovacion, .RimacSaludPension): the health pages carry
  -- "SCTR SALUD" (the readers that serve both lines test it), so health rules come first.
  ('RIMAC', 'SALUD', 'EXCLUSION', 'PDFCreator', 'RIMAC|LIQUIDACION NRO : |Nº CONTRATO|( - )', 'RIMAC_SALUD_EXCLUSION_PDFCREATOR'),
  ('RIMAC EPS', 'SALUD', 'EXCLUSION', '', 'RIMAC|LIQUIDACION NRO :|Nº CONTRATO :|TASA :|( - ) |SCTR SALUD', 'RIMAC_EPS_SCTR_SALUD_EXCLUSION'),
@@ -62,12 +62,12 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('RIMAC EPS', 'SALUD', 'AJUSTE NEGATIVO', 'PDFCreator', 'RIMAC|LIQUIDACION NRO|CONTRATO : AL|TASA :|S/|SCTR SALUD', 'RIMAC_EPS_SCTR_SALUD_AJUSTENEG_PDFCreator'),
  ('RIMAC', 'PENSION', 'AJUSTE NEGATIVO', 'PDFCreator', 'RIMAC|LIQUIDACION NRO : |Nº CONTRATO : |S/|( - )', 'RIMAC__SCTR_PENSION_AJUSTENEG_PDFCreator'),
 
- -- RIMAC SCTR inclusions (CiaRamoTipo.14, .15): the line is read from the page.
+ -- RIMAC SCTR inclusions (CiaRamoTipo.RimacSaludRenovacion, .RimacSaludPension): the line is read from the page.
  ('RIMAC', 'SALUDPENSION', 'INCLUSION', 'PDFCreator', 'RIMAC|SCTR|LIQUIDACION|CONTRATO :', 'RIMAC_SALUD_PENSION_INCLUSION_PDFCreator'),
  ('RIMAC', 'SALUDPENSION', 'INCLUSION', '', 'RIMAC|LIQUIDACION DE PRIMA|Usuario :|RIESGO N°|PRIMA N°', 'RIMAC_SALUD_PENSION_INCLUSION_CVARIOS'),
  ('RIMAC', 'SALUDPENSION', 'INCLUSION', '', 'RIMAC|LIQUIDACION DE PRIMA|Moneda|RIESGO N°|PRIMA N°|Prima Comercial Total', 'RIMAC_SALUD_PENSION_INCLUSION'),
 
- -- RIMAC SCTR renewals (CiaRamoTipo.13 to .16): health first ("SCTR SALUD"), pension after; the
+ -- RIMAC SCTR renewals (CiaRamoTipo.RimacEpsConstancias, .RimacSaludRenovacion, .RimacSaludPension, .RimacPensionMapfreEps): health first ("SCTR SALUD"), pension after; the
  -- JASPER readers (per-"SEDE" premium) before the VARIOS ones (premium under "Usuario :").
  ('RIMAC', 'SALUD', 'RENOVACION', 'PDFCreator', 'RIMAC|SCTR SALUD|LIQUIDACION DE PRIMA|RIESGO N° |Forma de Pago', 'RIMAC_SCTR_SALUD_RENOVACION_PDFCreator2_4'),
  ('RIMAC', 'SALUD', 'RENOVACION', 'PDFCreator', 'RIMAC|SCTR SALUD|LIQUIDACION NRO :|CONTRATO :|TASA :', 'RIMAC_SCTR_SALUD_RENOVACION_PDFCreator'),
@@ -80,7 +80,7 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('RIMAC', 'SALUD', 'RENOVACION', 'PDFium', 'RIMAC|SCTR SALUD|RENOVACION - LIQUIDACION|N°', 'RIMAC_SCTR_SALUD_RENOVACION_PDFIUM'),
  ('RIMAC', 'PENSION', 'RENOVACION', 'PDFium', 'RIMAC|RENOVACION - LIQUIDACION|N°', 'RIMAC_SCTR_PENSION_RENOVACION_PDFIUM'),
 
- -- RIMAC SCTR constancias (CiaRamoTipo.13): settlement and policy between the first dashes.
+ -- RIMAC SCTR constancias (CiaRamoTipo.RimacEpsConstancias): settlement and policy between the first dashes.
  ('RIMAC', 'SALUD', 'CONSTANCIA', 'JasperReports', 'RIMAC|CONSTANCIA|SCTR SALUD  N° |SCTR-', 'RIMAC_SCTR_SALUD_CONSTANCIA_JASPERMANUAL'),
  ('RIMAC', 'SALUD', 'CONSTANCIA', 'JasperReports', 'RIMAC|CONSTANCIA|SCTR SALUD|-', 'RIMAC_SCTR_SALUD_CONSTANCIA_JASPER'),
  ('RIMAC', 'PENSION', 'CONSTANCIA', 'JasperReports', 'RIMAC|CONSTANCIA|N° |SCTR-', 'RIMAC_SCTR_PENSION_CONSTANCIA_JASPERMANUAL'),
@@ -88,5 +88,5 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('RIMAC', 'SALUD', 'CONSTANCIA', 'PDFium', 'RIMAC|CONSTANCIA|SCTR SALUD|-', 'RIMAC_SCTR_SALUD_CONSTANCIA_PDFIUM'),
  ('RIMAC', 'PENSION', 'CONSTANCIA', 'PDFium', 'RIMAC|CONSTANCIA|SCTR|-', 'RIMAC_SCTR_PENSION_CONSTANCIA_PDFIUM'),
 
- -- MAPFRE EPS (CiaRamoTipo.16)
+ -- MAPFRE EPS (CiaRamoTipo.RimacPensionMapfreEps)
  ('MAPFRE EPS', 'EPS', 'ESTADO DE CUENTA', '', 'MAPFRE|ESTADO DE CUENTA|SALUD REGULAR', 'MAPFRE_EPS_EPS_ESTADO_CUENTA');

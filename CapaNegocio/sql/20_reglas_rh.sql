@@ -26,7 +26,7 @@ INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  ('RIMAC', 'VIDA LEY OBREROS', 'RENOVACION', '', 'RIMAC|VIDA LEY OBREROS|LiquidacionNro.|Vigencia de Póliza:  Desde |Póliza No. ', 'RIMAC_VIDALEY_OBRERO_RENOVACION'),
  ('RIMAC', 'VIDA LEY OBREROS', 'AJUSTE POSITIVO', '', 'RIMAC|VIDA LEY OBREROS|Liquidación de Prima:|Vigencia de Póliza:  Desde |Póliza No. ', 'RIMAC_VIDALEYOBREROS_AJUSTEPOSITIVO');
 
--- Vida Ley (RH_VIDALEY.vb, RH_VIDALEY.2.vb to RH_VIDALEY.8.vb)
+-- Vida Ley (RH_VIDALEY.vb and the other RH_VIDALEY.*.vb)
 INSERT INTO pelretra_regla (cia, ramo, tipo, creador, palabras, lector) VALUES
  -- CHUBB
  ('CHUBB', 'VIDA LEY', 'CONVENIO', '', 'CHUBB|VIDA LEY|Convenio de Pago|Comercial Vcto', 'CHUBB_VIDALEY_CONVENIO'),

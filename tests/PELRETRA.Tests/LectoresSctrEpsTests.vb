@@ -1,4 +1,4 @@
-''' <summary>Documents of the SCTR and EPS readers of CiaRamoTipo.9.vb to CiaRamoTipo.16.vb, classified by
+''' <summary>Documents of the SCTR and EPS readers of POSITIVA, PROTECTA, SANITAS, RIMAC and RIMAC EPS (CiaRamoTipo.*.vb), classified by
 ''' their rules (11_reglas_sctr_eps.sql) and read by their routines.</summary>
 Public Class LectoresSctrEpsTests
 
