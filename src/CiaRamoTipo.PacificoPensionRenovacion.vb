@@ -70,7 +70,7 @@ Partial Module CiaRamoTipo
                     ' N° ".
                     If Not IsNumeric(vPoliza) Then
                         currentText2 = fDevuelveLinea(currentText, "LIQUIDACION  DE", 0, 6).Trim
-                        vPoliza = Left(currentText2, If(currentText2.IndexOf(" ") > -1, currentText2.IndexOf(" "), currentText2.Length))
+                        vPoliza = currentText2.Split(" "c)(0)
                     End If
 
                     If Not IsNumeric(vPoliza) Then

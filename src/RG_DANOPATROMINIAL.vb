@@ -124,7 +124,7 @@ Module RG_DANOPATROMINIAL
                     Else
                         For i = 1 To cuantas
                             Vfechavencimientoprimeraletra = fDevuelveLinea(LineaTexto, "ILLARY", 0, i)
-                            Vncupon = Regex.Match(fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas + i).Trim, "^\d+").Value
+                            Vncupon = Regex.Match(fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas + i), "^\d+").Value
                             vLIQ = fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas * 2 + i)
                             vPrima = fDevuelveLinea(LineaTexto, "ILLARY", 0, cuantas * 3 + i)
                             LlenaLiquidaciones(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", Vncupon, "0", Vfechavencimientoprimeraletra, vSumaasegurada.Trim, VObs, "0", "0")

@@ -127,7 +127,7 @@ Module RG_TREC
                     For i = 1 To ncuotas
                         Vfechavencimientoprimeraletra = fDevuelveLinea(ss, "ILLARY", 0, i)
                         ' Only the leading digits of the coupon line are kept.
-                        Vncupon = Regex.Match(fDevuelveLinea(ss, "ILLARY", 0, ncuotas + i), "^\s*\d+").Value.Trim
+                        Vncupon = Regex.Match(fDevuelveLinea(ss, "ILLARY", 0, ncuotas + i), "^\d+").Value
                         vLIQ = fDevuelveLinea(ss, "ILLARY", 0, ncuotas * 2 + i)
                         vPrima = fDevuelveLinea(ss, "ILLARY", 0, ncuotas * 3 + i)
 
