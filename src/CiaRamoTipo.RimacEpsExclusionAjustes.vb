@@ -58,7 +58,7 @@ Partial Module CiaRamoTipo
             Next
             ' Close is repeated in the Catch because there is no Finally block. Any extraction or
             ' substring error ends the loop, so remaining pages are skipped while records already
-            ' added for earlier pages stay. The exception itself is discarded.
+            ' added for earlier pages stay. The exception goes on to the caller.
             reader.Close()
         Catch ex As Exception
             reader.Close()
@@ -216,8 +216,8 @@ Partial Module CiaRamoTipo
                     vFecIni = textoTotal.Substring(posini, posfin - posini).Trim
 
                     ' The end date is taken as the first word of the line that follows the first
-                    ' "S/" on the page. The page therefore needs an "S/" for this step to succeed.
-                    posini = textoTotal.IndexOf("S/")
+                    ' currency marker on the page: "S/", or "US$" on a page without "S/".
+                    posini = textoTotal.IndexOf(IIf(vMoneda = "SOL", "S/", "US$"))
                     posini = textoTotal.IndexOf(vbLf, posini) + 1
                     posfin = textoTotal.IndexOf(" ", posini)
                     vFecFin = textoTotal.Substring(posini, posfin - posini).Trim
@@ -277,7 +277,7 @@ Partial Module CiaRamoTipo
                     posini = fPaseEnter(textoTotal, posini, 4)
                     posfin = textoTotal.IndexOf(vbLf, posini)
                     vFecIni = textoTotal.Substring(posini, posfin - posini).Trim
-                    posini = textoTotal.IndexOf("S/")
+                    posini = textoTotal.IndexOf(IIf(vMoneda = "SOL", "S/", "US$"))
                     posini = textoTotal.IndexOf(vbLf, posini) + 1
                     posfin = textoTotal.IndexOf(" ", posini)
                     vFecFin = textoTotal.Substring(posini, posfin - posini).Trim
@@ -293,8 +293,8 @@ Partial Module CiaRamoTipo
                     vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
                     Call LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "NO", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", "0", "0", "01/01/1900", "0", "", "0", "0")
                     Call LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExt, vRamo, xCia)
+                    Exit For
                 End If
-                Exit For
             Next
             reader.Close()
         Catch ex As Exception
@@ -304,7 +304,7 @@ Partial Module CiaRamoTipo
     End Sub
     ''' <summary>
     ''' This parses the first settlement page of a positive SCTR pension adjustment, taking the
-    ''' amount from the first "S/" to the end of its line.
+    ''' amount from the first "S/" ("US$" on a dollar page) to the end of its line.
     ''' </summary>
     Public Sub RIMAC__SCTR_PENSION_AJUSTEPOS_PDFCreator(vFilename As String, vTipodoc As String, xCia As String)
         Dim reader As New PdfReader(vFilename)
@@ -340,7 +340,7 @@ Partial Module CiaRamoTipo
                     posini = PosicionCadena(0, textoTotal, "LIQUIDACION NRO : ")
                     posfin = textoTotal.IndexOf(" ", posini)
                     vLIQ = textoTotal.Substring(posini, posfin - posini).Trim
-                    posini = PosicionCadena(0, textoTotal, "S/")
+                    posini = PosicionCadena(0, textoTotal, IIf(vMoneda = "SOL", "S/", "US$"))
                     posfin = textoTotal.IndexOf(vbLf, posini)
                     vPrima = textoTotal.Substring(posini, posfin - posini).Trim
                     vFecIni = IIf(IsDate(vFecIni), vFecIni, "01/01/1900")
@@ -394,7 +394,7 @@ Partial Module CiaRamoTipo
                     posini = PosicionCadena(0, textoTotal, "LIQUIDACION NRO : ")
                     posfin = textoTotal.IndexOf(" ", posini)
                     vLIQ = textoTotal.Substring(posini, posfin - posini).Trim
-                    posini = PosicionCadena(0, textoTotal, "S/")
+                    posini = PosicionCadena(0, textoTotal, IIf(vMoneda = "SOL", "S/", "US$"))
                     posfin = textoTotal.IndexOf(vbLf, posini)
                     vPrima = textoTotal.Substring(posini, posfin - posini).Trim
                     ' The "( - )" marker is removed from the amount text, so only the figure is
@@ -404,8 +404,8 @@ Partial Module CiaRamoTipo
                     vFecFin = IIf(IsDate(vFecFin), vFecFin, "01/01/1900")
                     Call LlenaMatriz_SP(vPoliza, vFecIni, vFecFin, vPrima, vPrimaTOTAL, vLIQ, vMoneda, "SI", vFilename, vCliente, vTipodoc, vRamo, xCia, "N", "0", "0", "0", "01/01/1900", "0", "", "0", "0")
                     Call LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, vExt, vRamo, xCia)
+                    Exit For
                 End If
-                Exit For
             Next
             reader.Close()
         Catch ex As Exception

@@ -50,11 +50,10 @@ Partial Module CiaRamoTipo
         Dim vExt As String = ""
         Dim vArchivo As String = ""
         Dim vTipoDoc As String = ""
-        ' The Try surrounds the whole loop, so an exception on any one file ends the scan of the
-        ' remaining files in the folder.
-        Try
-            ' GetFiles with only a path lists the top folder, not subfolders.
-            For Each Foundfile As String In My.Computer.FileSystem.GetFiles(vDirectorio)
+        ' GetFiles with only a path lists the top folder, not subfolders. Each file has its own
+        ' Try, so an exception on one file is reported and the scan goes on with the next file.
+        For Each Foundfile As String In My.Computer.FileSystem.GetFiles(vDirectorio)
+            Try
                 vExt = IO.Path.GetExtension(Foundfile)
                 ' Cleared for each file so one file's policy or settlement cannot carry into the
                 ' next.
@@ -102,9 +101,10 @@ Partial Module CiaRamoTipo
                         ' means AnalizaEXCEL produced no policy, and nothing is recorded.
                         If vPoliza.Length > 0 Then Call LlenaMatriz_IA(vPoliza, vLIQ, vTipoDoc, vLIQ, Foundfile, vExt, vRamo, VCia)
                 End Select
-            Next
-        Catch ex As Exception
-        End Try
+            Catch ex As Exception
+                Console.Error.WriteLine(Foundfile & ": " & ex.Message)
+            End Try
+        Next
     End Sub
     '--------------------------------------------------------------
     '---------------- MILAVAN   -------------------------

@@ -211,7 +211,7 @@ Module Procedimientos
         ReleaseComObject(xlBook)
         ReleaseComObject(xlSheet1)
         Exit Sub
-L0:         xlBook.Close()
+L0:         If xlBook IsNot Nothing Then xlBook.Close()
         xlApp.Quit()
         ReleaseComObject(xlApp)
         ReleaseComObject(xlBook)
@@ -244,25 +244,29 @@ L0:         xlBook.Close()
             If Not Directory.Exists(vDirLIQ) Then Directory.CreateDirectory(vDirLIQ)
             If Not Directory.Exists(vDirANX) Then Directory.CreateDirectory(vDirANX)
             For I As Integer = 0 To cMtz_Moverfiles
+                Try
 
-                Dim vSplit As String() = Regex.Split(vMtz_MoverFiles(I), "#,#")
-                fileOrigen = vSplit(0)
-                vTipoDocumento = vSplit(1)
-                filename = Path.GetFileName(fileOrigen)
+                    Dim vSplit As String() = Regex.Split(vMtz_MoverFiles(I), "#,#")
+                    fileOrigen = vSplit(0)
+                    vTipoDocumento = vSplit(1)
+                    filename = Path.GetFileName(fileOrigen)
 
-                Select Case vTipoDocumento.ToUpper
-                    Case "LIQ", "RENOVACION"
-                        fileDestino = vDirLIQ & "\" & filename
-                    Case Else
-                        fileDestino = vDirANX & "\" & filename
-                End Select
-                If File.Exists(fileOrigen) = True Then
-                    'mover archivos
-                    FileCopy(fileOrigen, fileDestino)
-                    File.Delete(fileOrigen)
-                    'Audit
-                    cAudit.InsertarAuditoria_Archivo(filename, "OK", vUSUARIO_SACS.ToUpper)
-                End If
+                    Select Case vTipoDocumento.ToUpper
+                        Case "LIQ", "RENOVACION"
+                            fileDestino = vDirLIQ & "\" & filename
+                        Case Else
+                            fileDestino = vDirANX & "\" & filename
+                    End Select
+                    If File.Exists(fileOrigen) = True Then
+                        'mover archivos
+                        FileCopy(fileOrigen, fileDestino)
+                        File.Delete(fileOrigen)
+                        'Audit
+                        cAudit.InsertarAuditoria_Archivo(filename, "OK", vUSUARIO_SACS.ToUpper)
+                    End If
+                Catch ex As Exception
+                    Console.Error.WriteLine(vMtz_MoverFiles(I) & ": " & ex.Message)
+                End Try
             Next
         Catch ex As Exception
 
@@ -464,7 +468,7 @@ L0:         xlBook.Close()
             vini = vTexto.IndexOf(TextoBuscar) + 1
 
             fDevuelveValorDoble = fDevuelveLinea(vTexto, TextoBuscar, vini, Lineas).Trim
-            fDevuelveValorDoble = Left(fDevuelveValorDoble, fDevuelveValorDoble.IndexOf(" ")).Trim
+            fDevuelveValorDoble = fDevuelveValorDoble.Split(" "c)(0).Trim
 
         Catch ex As Exception
             fDevuelveValorDoble = "ERR"

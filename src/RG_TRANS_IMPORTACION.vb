@@ -126,7 +126,7 @@ Module RG_TRANS_IMPORTACION
 
         Catch ex As Exception
             ' Any exception ends the parse after closing the reader. Registrations already made
-            ' are not undone here, and the caller gets no signal.
+            ' are not undone here, and the exception goes on to the caller.
             oReader.Close()
             Throw
         End Try

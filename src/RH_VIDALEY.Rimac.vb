@@ -67,8 +67,8 @@ Partial Module RH_VIDALEY
                 ' vTipodoc.
                 LlenaMatriz_IA(vPoliza, vLIQ, "LIQ", vLIQ, vFilename, sourceFile, vRamo, xCia)
             End If
-            ' The reader is closed on both paths. Because the exception is dropped, a malformed
-            ' page leaves no record unless the calls above already ran.
+            ' The reader is closed on both paths. The exception goes on to the caller, and a
+            ' malformed page leaves no record unless the calls above already ran.
             objreader.Close()
         Catch ex As Exception
             objreader.Close()

@@ -48,6 +48,12 @@ Public Class AdjuntosExtrasTests
         Assert.Equal({FilaIA("12345678", mes(conD1), tipo, conD1, "XLS", "RIMAC EPS"),
                       FilaIA("87654321", mes(conA1), tipo, conA1, "XLS", "RIMAC EPS")}.OrderBy(Function(f) f),
                      FilasIA())
+
+        ' A file that is no workbook: AnalizaEXCEL closes what it opened and finds no policy.
+        Dim roto = carpeta & "roto.xls", poliza = "", otro = ""
+        File.WriteAllText(roto, "no es un libro")
+        Procedimientos.AnalizaEXCEL(roto, poliza, otro, otro, otro, otro, otro)
+        Assert.Equal("", poliza)
     End Sub
 
     <Fact>

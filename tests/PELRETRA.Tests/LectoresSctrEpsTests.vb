@@ -67,4 +67,52 @@ Public Class LectoresSctrEpsTests
                      Campos(Procedimientos.vMtz_SP(0), ruta))
     End Sub
 
+    ''' <summary>Writes the PDF (creator PDFCreator) in a new folder, classifies and reads it; returns
+    ''' its class and its one SP row.</summary>
+    Private Function LeerUnaFila(archivo As String, ParamArray paginas() As String) As String
+        Dim carpeta = CarpetaNueva(), ruta = carpeta & archivo
+        CrearPdf(ruta, "PDFCreator 2.5", paginas)
+        Dim e = Assert.Single(ClasificarYLeer(carpeta))
+        Assert.Equal(0, Procedimientos.cMtz_SP)
+        Return e.Substring(0, e.IndexOf("#,#")) & "=" & Campos(Procedimientos.vMtz_SP(0), ruta)
+    End Function
+
+    ''' <summary>RIMAC SCTR adjustments: a negative one whose settlement is on its second page (health
+    ''' and pension), and a positive health one in dollars, whose page has "US$" and no "S/".</summary>
+    <Fact>
+    Public Sub RimacSctrAjustes()
+        Dim salud = Function(moneda As String) "LIQUIDACION NRO : 7701701 AJUSTE" & vbLf & "VIGENCIA DEL CONTRATO : AL" & vbLf & "a" & vbLf & "b" & vbLf &
+            "c" & vbLf & "01/03/2025" & vbLf & "d" & vbLf & "MINERA DEL SUR S.A.C." & vbLf & "9201701" & vbLf & "MONEDA " & moneda & vbLf &
+            "31/03/2025 FIN" & vbLf & "TASA : 1.5" & vbLf & "x" & vbLf & "120.50" & vbLf & "RIMAC EPS - SCTR SALUD"
+        Dim fila = "9201701|01/03/2025|31/03/2025|120.50||7701701|{0}|NO|PDF|MINERA DEL SUR S.A.C.|{1}|SALUD|RIMAC EPS|N|0|0|0|01/01/1900|0||0|0"
+
+        Assert.Equal("RIMAC EPS/SALUD/AJUSTE NEGATIVO/RIMAC_EPS_SCTR_SALUD_AJUSTENEG_PDFCreator=" & String.Format(fila, "SOL", "AJUSTE NEGATIVO"),
+                     LeerUnaFila("AN_9201701.pdf", "RIMAC EPS - SCTR SALUD" & vbLf & "DETALLE DE ASEGURADOS", salud("S/")))
+        Assert.Equal("RIMAC/PENSION/AJUSTE NEGATIVO/RIMAC__SCTR_PENSION_AJUSTENEG_PDFCreator=9201801|01/03/2025|31/03/2025|80.00||7701801|SOL|SI|PDF|MINERA DEL SUR S.A.C.|AJUSTE NEGATIVO|PENSION|RIMAC|N|0|0|0|01/01/1900|0||0|0",
+                     LeerUnaFila("AN_9201801.pdf", "RIMAC SEGUROS - SCTR PENSION" & vbLf & "DETALLE DE ASEGURADOS",
+                                 "RIMAC SEGUROS - SCTR PENSION" & vbLf & "LIQUIDACION NRO : 7701801 AJUSTE" & vbLf & "Nº CONTRATO : 01/03/2025 31/03/2025" & vbLf &
+                                 "a" & vbLf & "MINERA DEL SUR S.A.C." & vbLf & "9201801" & vbLf & "TOTAL ( - ) S/ 80.00" & vbLf & "fin"))
+        Assert.Equal("RIMAC EPS/SALUD/AJUSTE POSITIVO/RIMAC_EPS_SCTR_SALUD_AJUSTEPOS_PDFCreator=" & String.Format(fila, "DOL", "AJUSTE POSITIVO"),
+                     LeerUnaFila("AP_9201701.pdf", salud("US$")))
+    End Sub
+
+    ''' <summary>A PACIFICO pension inclusion: every page is a row, and on a settlement page the line
+    ''' under the second "POLIZA N°" may hold the policy alone.</summary>
+    <Fact>
+    Public Sub PacificoPensionInclusion()
+        Dim carpeta = CarpetaNueva(), ruta = carpeta & "I_9201901.pdf"
+        CrearPdf(ruta, "Oracle Reports",
+                 "PACIFICO SEGUROS - SCTR PENSIONES" & vbLf & "DOCUMENTO DE AJUSTE DE PRIMAS" & vbLf & "LIQUIDACION DE PRIMA Nº: 7701901" & vbLf &
+                 "Vigencia 01/03/2025 al 31/03/2025" & vbLf & "POLIZA : 9201901" & vbLf & "MONEDA SOLES" & vbLf & "Contratante" & vbLf & "a" & vbLf & "b" & vbLf &
+                 "MINERA DEL SUR S.A.C." & vbLf & "TOTAL  A COBRAR :" & vbLf & "TOTAL  A COBRAR :" & vbLf & "c" & vbLf & "d" & vbLf & "e" & vbLf & "200.00" & vbLf & "fin",
+                 "LIQUIDACION  DE  PRIMA      Nº 7701902 DEL" & vbLf & "Vigencia  : a" & vbLf & "Vigencia  : 01/03/2025 al 31/03/2025" & vbLf &
+                 "POLIZA N° POLIZA N°" & vbLf & "9201901" & vbLf & "MONEDA S/" & vbLf & "Asegurado Asegurado" & vbLf & "a" & vbLf &
+                 "MINERA DEL SUR S.A.C.MINERA DEL SUR S.A.C." & vbLf & "PRIMA COMERCIAL" & vbLf & "50.00" & vbLf & "fin")
+
+        Assert.StartsWith("PACIFICO/PENSION/INCLUSION/PACIFICO_SCTR_PENSION_INCLUSION#,#", Assert.Single(ClasificarYLeer(carpeta)))
+        Assert.Equal(1, Procedimientos.cMtz_SP)
+        Assert.Equal("9201901|01/03/2025|31/03/2025|50.00||7701902|SOL|SI|PDF|MINERA DEL SUR S.A.C.|INCLUSION|PENSION|PACIFICO|N|0|0|0|01/01/1900|0||0|0",
+                     Campos(Procedimientos.vMtz_SP(1), ruta))
+    End Sub
+
 End Class
